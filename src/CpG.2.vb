@@ -343,7 +343,7 @@ Partial Public Class CpG
         Me.Controls.Add(Me.progFiles)
         Me.Controls.Add(Me.lblInfo)
         Me.Controls.Add(Me.pCpG)
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
         Me.Menu = Me.mmStrips

@@ -32,7 +32,7 @@ Public Class Result
         End Set
     End Property
 
-    Public Property Has_Result() As Boolean
+    Public Property bAlign() As Boolean
         Get
             Return bResult
         End Get

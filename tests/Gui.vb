@@ -1,0 +1,92 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Runs test bodies on one UI thread, the way the program runs, and answers the message boxes
+''' (and any other modal form a test names) that the program shows on the way.
+''' </summary>
+Public Module Gui
+    Private ReadOnly colWork As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private thdUI As Thread
+    ''' <summary>The text of every message box answered, oldest first.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    ''' <summary>Answers for the next message boxes; with none left a box gets its first button.</summary>
+    Public ReadOnly Replies As New Queue(Of MsgBoxResult)
+    ''' <summary>Called with any other modal form; returns True once it has answered it.</summary>
+    Public OnDialog As Func(Of Form, Boolean)
+
+    Public Sub Run(ByVal body As Action)
+        SyncLock colWork
+            If thdUI Is Nothing Then
+                thdUI = New Thread(AddressOf Pump)
+                thdUI.SetApartmentState(ApartmentState.STA)
+                thdUI.IsBackground = True
+                thdUI.Start()
+            End If
+        End SyncLock
+        Dim exFault As Exception = Nothing
+        Using evDone As New ManualResetEventSlim
+            colWork.Add(Sub()
+                            Try
+                                body()
+                            Catch ex As Exception
+                                exFault = ex
+                            Finally
+                                Messages.Clear()
+                                Replies.Clear()
+                                OnDialog = Nothing
+                                evDone.Set()
+                            End Try
+                        End Sub)
+            evDone.Wait()
+        End Using
+        If exFault IsNot Nothing Then Throw New Exception(exFault.Message, exFault)
+    End Sub
+
+    Private Sub Pump()
+        Dim tmr As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler tmr.Tick, AddressOf Answer
+        tmr.Start()
+        For Each job As Action In colWork.GetConsumingEnumerable()
+            job()
+        Next
+    End Sub
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not frm.Visible OrElse Not frm.Modal Then Continue For
+            If frm.GetType().Name = "MessageBoxForm" Then
+                Messages.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
+                Dim btns As MessageBoxButtons = frm.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+                Dim reply As MsgBoxResult = If(Replies.Count > 0, Replies.Dequeue(), If(btns = MessageBoxButtons.OK OrElse btns = MessageBoxButtons.OKCancel, MsgBoxResult.Ok, MsgBoxResult.Yes))
+                frm.DialogResult = CType(reply, DialogResult)
+            ElseIf OnDialog IsNot Nothing AndAlso OnDialog(frm) Then
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The program's default instance of a form, My.Forms.X, as the program itself reaches it.</summary>
+    Public Function MyForm(ByVal strName As String) As Form
+        Dim asm As Assembly = GetType(Global.CpG.CpG).Assembly
+        Dim objForms As Object = asm.GetType("CpG.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Return objForms.GetType().GetProperty(strName).GetValue(objForms)
+    End Function
+
+    ''' <summary>A private member of the program's own code: a field's value, or a method's result.</summary>
+    Public Function Member(ByVal obj As Object, ByVal strName As String, ParamArray args() As Object) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static
+        Dim t As Type = If(TypeOf obj Is Type, obj, obj.GetType())
+        Dim target As Object = If(TypeOf obj Is Type, Nothing, obj)
+        Dim fld As FieldInfo = t.GetField(strName, flags)
+        If fld IsNot Nothing AndAlso args.Length = 0 Then Return fld.GetValue(target)
+        Dim prop As PropertyInfo = t.GetProperty(strName, flags)
+        If prop IsNot Nothing AndAlso args.Length = 0 Then Return prop.GetValue(target)
+        Dim mi As MethodInfo = t.GetMethods(flags).First(Function(m) m.Name = strName AndAlso m.GetParameters().Length = args.Length)
+        Try
+            Return mi.Invoke(target, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+End Module
