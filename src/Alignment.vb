@@ -177,7 +177,7 @@ Public Class Alignment
             Next
         Next
         ' Each trace point takes 2 pixels across, so 240 points give a 480 pixel wide image.
-        bitDraw = New Bitmap(iTempCount * 2, 200, Drawing.Imaging.PixelFormat.Format16bppRgb555)
+        bitDraw = New Bitmap(iTempCount * 2, 200, Drawing.Imaging.PixelFormat.Format32bppRgb)
         rcDest.X = 0
         rcDest.Y = 0
         rcDest.Width = iTempCount * 2

@@ -162,7 +162,7 @@ Public Class Answer
         End Try
     End Sub
 
-    Private Sub txtAnswer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtAnswer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAnswer.TextChanged
         blnchange = True
     End Sub
 

@@ -114,7 +114,7 @@ Public Class Convert_Seq
                 Exit Sub
             End If
             RefFile = strFile
-            lblRef.Text = "Current CpG island sequence is: " & RefFile.Substring(RefFile.LastIndexOf("\") + 1)
+            lblRef.Text = "Current CpG island sequence is: " & RefFile.Substring(RefFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
             ' From here RefFile holds the upper-cased sequence, not the path; OK_Button_Click
             ' passes it to DNA_Manip as the sequence. The label above is set first, while the path
             ' is still available.

@@ -540,7 +540,7 @@ Partial Public Class CpG
         Next
         pCpG.Image = btm
         sCount = "Out of " & iCount(0).ToString & " CpG dinucleotides there are " & iCount(1).ToString & _
-                 " unmethylated and " & iCount(2).ToString & " methylated CpGs. " & iCount(3).ToString & " were untyped and " & _
+                 " methylated and " & iCount(2).ToString & " unmethylated CpGs. " & iCount(3).ToString & " were untyped and " & _
                   iCount(4).ToString & " were not found."
         ' The title is reset because My_Name sets it to each name while files are processed.
         Text = "CpG"

@@ -524,7 +524,7 @@ Partial Public Class CpG
             Dim strFile As New IO.StreamWriter(strEDIFile, False)
             strFile.Write(strText)
             strFile.Close()
-            MsgBox("The file was saved as '" & strEDIFile.Substring(strEDIFile.LastIndexOf("\") + 1) & "'", MsgBoxStyle.Information, "Data saved")
+            MsgBox("The file was saved as '" & strEDIFile.Substring(strEDIFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1) & "'", MsgBoxStyle.Information, "Data saved")
         Catch exERror As Exception
             MsgBox("Could not save the data to file.", MsgBoxStyle.Information, "Error")
         End Try

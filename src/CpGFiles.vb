@@ -50,7 +50,7 @@ Public Class CpGFiles
         If sDir <> Nothing Then
             Search_Dir = sDir
         ElseIf sRef <> Nothing Then
-            Search_Dir = sRef.Substring(0, sRef.LastIndexOf("\") + 1)
+            Search_Dir = sRef.Substring(0, sRef.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
 
         End If
 
@@ -87,7 +87,7 @@ Public Class CpGFiles
 
         ' Only the last folder name, upper-cased, is shown.
         Me.Label2.Text = "Select the folder that contains the bisulphite treated DNA sequence files." & vbCrLf & vbCrLf & _
-        sDir.Substring(sDir.LastIndexOf("\") + 1).ToUpper
+        sDir.Substring(sDir.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1).ToUpper
 
         bD = True
 
@@ -110,7 +110,7 @@ Public Class CpGFiles
 
         sRef = sTmp
         Me.Label1.Text = "Select a text file that contains the CpG island sequence as it is found in the genome." & vbCrLf & vbCrLf & _
-        sRef.Substring(sRef.LastIndexOf("\") + 1).ToUpper
+        sRef.Substring(sRef.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1).ToUpper
         bR = True
 
         If bD = True Then

@@ -28,7 +28,7 @@ Public Class PrimerFile
         ' An empty or "Cancel" result keeps any earlier selection.
         If s = "" Or s = "Cancel" Then Exit Sub
         sRef = s
-        Label1.Text = "Select a text file that contains the CpG island sequence as it is found in the genome." & ControlChars.CrLf & sRef.Substring(sRef.LastIndexOf("\") + 1)
+        Label1.Text = "Select a text file that contains the CpG island sequence as it is found in the genome." & ControlChars.CrLf & sRef.Substring(sRef.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         bR = True
         ' OK is enabled only once a file and a strand are both chosen; the strand handler checks
         ' the same pair.

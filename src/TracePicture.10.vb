@@ -393,7 +393,7 @@ Partial Public Class TracePicture
                     ElseIf sFile.Substring(sFile.Length - 4).ToLower = ".txt" Or sFile.Substring(sFile.Length - 4).ToLower = ".seq" Then
                         iTemp = OpenTXT(sFile, True)
                         fileType = ".txt"
-                        RaiseEvent CpGName("Text file " + sFile.Substring(sFile.LastIndexOf("\") + 1), gCount)
+                        RaiseEvent CpGName("Text file " + sFile.Substring(sFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), gCount)
                         If Me.Visible = False Then Application.DoEvents()
                     End If
 
@@ -488,7 +488,7 @@ Partial Public Class TracePicture
                             ' at least two entries; the Alignment is kept either way.
                             If Document.GetUpperBound(1) > 0 Then
                                 Document(0, 0) = sFile
-                                Document(1, 0) = sFile.Substring(sFile.LastIndexOf("\") + 1)
+                                Document(1, 0) = sFile.Substring(sFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                                 Call docCol.Add(Document, docCol.Count.ToString)
                             End If
                             Dim c As Alignment
@@ -592,7 +592,7 @@ Partial Public Class TracePicture
                 If iTemp = 1 Then
                     fCount = fCount + 1
                     gCount = (fCount / NumFiles) * 100
-                    fileName = strFile.Substring(strFile.LastIndexOf("\") + 1)
+                    fileName = strFile.Substring(strFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
                     iNewRes = Make_REF_Col(strRef, withCpG)
                     If iNewRes.bAlign Then
                         strType = ""

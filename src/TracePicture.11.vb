@@ -184,7 +184,7 @@ Partial Public Class TracePicture
         Next
         Dim Boarder As Rectangle
         ' Example: StartPoint 100 and EndPoint 400 give a 600 by 200 pixel image.
-        Dim bmp As New Bitmap(IArrayWidth * 2, 200, PixelFormat.Format16bppRgb555)
+        Dim bmp As New Bitmap(IArrayWidth * 2, 200, PixelFormat.Format32bppRgb)
         Boarder.X = 0
         Boarder.Y = 0
         Boarder.Width = IArrayWidth * 2

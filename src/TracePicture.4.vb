@@ -35,8 +35,8 @@ Partial Public Class TracePicture
         Catch ex As Exception
             Return -1
         End Try
-        Me.Text = "ABI trace of " & strfile.Substring(strfile.LastIndexOf("\") + 1)
-        RaiseEvent CpGName("ABI trace of " & strfile.Substring(strfile.LastIndexOf("\") + 1), gCount)
+        Me.Text = "ABI trace of " & strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+        RaiseEvent CpGName("ABI trace of " & strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), gCount)
 
         If Me.Visible = False Then
             System.Windows.Forms.Application.DoEvents()
@@ -232,8 +232,8 @@ Partial Public Class TracePicture
         Catch ex As Exception
             Return -1
         End Try
-        Me.Text = "ABI trace of " & strfile.Substring(strfile.LastIndexOf("\") + 1)
-        RaiseEvent CpGName("ABI trace of " & strfile.Substring(strfile.LastIndexOf("\") + 1), gCount)
+        Me.Text = "ABI trace of " & strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+        RaiseEvent CpGName("ABI trace of " & strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), gCount)
 
         If Me.Visible = False Then
             System.Windows.Forms.Application.DoEvents()

@@ -90,8 +90,8 @@ Inherits System.Windows.Forms.Form
         End Try
         ' Runs only after a successful read but before the header checks, so a rejected file
         ' still renames the window.
-        Me.Text = "SCF trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1)
-        RaiseEvent CpGName("SCF trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1), Me.gCount)
+        Me.Text = "SCF trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+        RaiseEvent CpGName("SCF trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), Me.gCount)
 
         If Me.Visible = False Then
             Application.DoEvents()
@@ -248,9 +248,9 @@ Inherits System.Windows.Forms.Form
     ''' </summary>
     Private Function ESDOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
 
-        Me.Text = "MegaBace trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1)
+        Me.Text = "MegaBace trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
 
-        RaiseEvent CpGName("MegaBace trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1), Me.gCount)
+        RaiseEvent CpGName("MegaBace trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), Me.gCount)
 
         If Me.Visible = False Then
             Application.DoEvents()
@@ -404,9 +404,9 @@ Inherits System.Windows.Forms.Form
     ''' </summary>
     Private Function OpenFile(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
 
-        Me.Text = "MegaBace trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1)
+        Me.Text = "MegaBace trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
 
-        RaiseEvent CpGName("MegaBace trace of " + strfile.Substring(strfile.LastIndexOf("\") + 1), Me.gCount)
+        RaiseEvent CpGName("MegaBace trace of " + strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1), Me.gCount)
 
         If Me.Visible = False Then
             Application.DoEvents()

@@ -359,7 +359,7 @@ Partial Public Class TracePicture
         Dim localColorPenG As System.Drawing.Pen = New System.Drawing.Pen(Color.Black, 1)
         Dim localColorPenT As System.Drawing.Pen = New System.Drawing.Pen(Color.Green, 1)
         Dim grphx As Graphics = e.Graphics
-        Dim strFileName As String = strDataFile.Substring(strDataFile.LastIndexOf("\") + 1)
+        Dim strFileName As String = strDataFile.Substring(strDataFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
 
         grphx.DrawString("Page " & Me.intPage & " of sequence from file " & strFileName & _
             ". Using a base call cut off of " & TextBox1.Text.ToString & " between scans: " & _
@@ -524,7 +524,7 @@ Partial Public Class TracePicture
         ' Scans 1000 to 1400 give an 800-pixel-wide bitmap.
         BasesInImage = (PX - StartPeak) * 2
 
-        Bk = New Bitmap(BasesInImage, P1.Height, Drawing.Imaging.PixelFormat.Format16bppRgb555)
+        Bk = New Bitmap(BasesInImage, P1.Height, Drawing.Imaging.PixelFormat.Format32bppRgb)
 
         srcRect.X = 0
         srcRect.Y = 0

@@ -69,7 +69,7 @@ Partial Public Class TracePicture
             For iRes = 0 To strTyp.GetUpperBound(0)
                 Trace_Array = IO.Directory.GetFiles(strDir, "*." & strTyp(iRes))
                 For Each strfile In Trace_Array
-                    strSeq = strfile.Substring(strfile.LastIndexOf("\") + 1).ToLower
+                    strSeq = strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1).ToLower
 
                     If strTyp(iRes) = "rsd" Then
                         istatus = OpenFile(strfile, True)
@@ -588,7 +588,7 @@ Partial Public Class TracePicture
             For i = 0 To seq_array.GetUpperBound(0)
                 Trace_Array = IO.Directory.GetFiles(strDir, "*." & seq_array(i))
                 For Each strfile In Trace_Array
-                    currSeq = strfile.Substring(strfile.LastIndexOf("\") + 1).ToLower
+                    currSeq = strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1).ToLower
 
                     If seq_array(i) = "rsd" Then
                         istatus = OpenFile(strfile, True)
@@ -683,7 +683,7 @@ Partial Public Class TracePicture
 
                 Trace_Array = IO.Directory.GetFiles(strDir, "*." & seq_array(i))
                 For Each strfile In Trace_Array
-                    currSeq = strfile.Substring(strfile.LastIndexOf("\") + 1).ToLower
+                    currSeq = strfile.Substring(strfile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1).ToLower
 
                     If seq_array(i) = "rsd" Then
                         istatus = OpenFile(strfile, True)

@@ -12,8 +12,11 @@ Public Module Gui
     Public ReadOnly Messages As New List(Of String)
     ''' <summary>Answers for the next message boxes; with none left a box gets its first button.</summary>
     Public ReadOnly Replies As New Queue(Of MsgBoxResult)
+    ''' <summary>Paths for the next file and folder dialogs; with none left a dialog is cancelled.</summary>
+    Public ReadOnly Files As New Queue(Of String)
     ''' <summary>Called with any other modal form; returns True once it has answered it.</summary>
     Public OnDialog As Func(Of Form, Boolean)
+    Private ReadOnly colAnswered As New HashSet(Of Form)
 
     Public Sub Run(ByVal body As Action)
         SyncLock colWork
@@ -34,6 +37,7 @@ Public Module Gui
                             Finally
                                 Messages.Clear()
                                 Replies.Clear()
+                                Files.Clear()
                                 OnDialog = Nothing
                                 evDone.Set()
                             End Try
@@ -54,17 +58,44 @@ Public Module Gui
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
         For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not frm.Visible OrElse Not frm.Modal Then Continue For
+            If Not frm.Visible OrElse Not frm.Modal OrElse colAnswered.Contains(frm) Then Continue For
+            colAnswered.Add(frm)
             If frm.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                 Dim btns As MessageBoxButtons = frm.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
                 Dim reply As MsgBoxResult = If(Replies.Count > 0, Replies.Dequeue(), If(btns = MessageBoxButtons.OK OrElse btns = MessageBoxButtons.OKCancel, MsgBoxResult.Ok, MsgBoxResult.Yes))
                 frm.DialogResult = CType(reply, DialogResult)
-            ElseIf OnDialog IsNot Nothing AndAlso OnDialog(frm) Then
-                Exit For
+            ElseIf frm.GetType().Name = "DialogForm" Then
+                Dim dlg As Object = Field(frm, "owner")
+                Dim strFile As String = If(Files.Count > 0, Files.Dequeue(), Nothing)
+                If strFile Is Nothing Then
+                    frm.DialogResult = DialogResult.Cancel
+                ElseIf TypeOf dlg Is FolderBrowserDialog Then
+                    CType(dlg, FolderBrowserDialog).SelectedPath = strFile
+                    frm.DialogResult = DialogResult.OK
+                Else
+                    CType(Field(dlg, "fileNameComboBox"), ComboBox).Text = strFile
+                    CType(Field(dlg, "openSaveButton"), Button).PerformClick()
+                End If
+            ElseIf OnDialog IsNot Nothing Then
+                ' Posted, so that the dialogs it opens in turn are answered by later ticks.
+                Dim fnDialog As Func(Of Form, Boolean) = OnDialog
+                frm.BeginInvoke(New Action(Sub()
+                                               If Not fnDialog(frm) Then colAnswered.Remove(frm)
+                                           End Sub))
+            Else
+                colAnswered.Remove(frm)
             End If
         Next
     End Sub
+
+    Private Function Field(ByVal obj As Object, ByVal strName As String) As Object
+        Dim t As Type = obj.GetType()
+        While t.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance) Is Nothing
+            t = t.BaseType
+        End While
+        Return t.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
+    End Function
 
     ''' <summary>The program's default instance of a form, My.Forms.X, as the program itself reaches it.</summary>
     Public Function MyForm(ByVal strName As String) As Form
