@@ -650,7 +650,7 @@ Partial Public Class TracePicture
                                 If iLeft - iRight > 99 And bCurCG Then
                                     ' File names were lowercased above, so the extension matches.
                                     ' Example: "a.ab1" with site window W gives "a_W.png".
-                                    fileNamePNG = strDir + "\" + fileName.Replace(strExtension, "_" + newCG(i) + ".png")
+                                    fileNamePNG = IO.Path.Combine(strDir, fileName.Replace(strExtension, "_" + newCG(i) + ".png"))
                                     Dim nBMP As System.Drawing.Bitmap = DrawPlot(iRight, iLeft, adjustCut, iCount2, iNewRes.Reverse)
                                     nBMP.Save(fileNamePNG)
                                     strDoc = strDoc & "<td><IMG SRC=" & _
@@ -672,7 +672,7 @@ Partial Public Class TracePicture
 
             strDoc = strDoc + "</table></BODY></HTML>"
             ' False overwrites any earlier CG_Results.htm.
-            Dim fileStr As New StreamWriter(strDir + "\" + "CG_Results.htm", False)
+            Dim fileStr As New StreamWriter(IO.Path.Combine(strDir, "CG_Results.htm"), False)
             fileStr.Write(strDoc)
             fileStr.Close()
         Catch ex As Exception

@@ -64,12 +64,12 @@ Partial Public Class TracePicture
             Try
                 ' CreateDirectory does nothing when the folder already exists. Any error here is
                 ' ignored and left to CG_Hunt_web.
-                IO.Directory.CreateDirectory(FolderLoc & "\CpG_Results")
+                IO.Directory.CreateDirectory(IO.Path.Combine(FolderLoc, "CpG_Results"))
             Catch ex As Exception
 
             End Try
 
-            CG_Hunt_web(CG, RefSeq, FileList, FolderLoc & "\CpG_Results", gWithCpG)
+            CG_Hunt_web(CG, RefSeq, FileList, IO.Path.Combine(FolderLoc, "CpG_Results"), gWithCpG)
             MsgBox("The web page and image files are in the 'CpG Results' " & _
             " directory located in the data files directory.", _
                        MsgBoxStyle.Information, "File created")

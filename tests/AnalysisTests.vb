@@ -23,10 +23,8 @@ Public Class AnalysisTests
         Return strDir
     End Function
 
-    ''' <summary>Runs "CpG analysis > Interactive view..." on the main window, answering its CpGFiles dialog.</summary>
-    Public Shared Function Analyse(ByVal strRef As String, ByVal strDir As String) As Form
-        Dim frm As Form = Gui.MyForm("CpG")
-        If Not frm.Visible Then frm.Show()
+    ''' <summary>Answers the next CpGFiles dialog with a reference and a folder of reads.</summary>
+    Public Shared Sub AnswerFiles(ByVal strRef As String, ByVal strDir As String)
         Gui.OnDialog = Function(dlg As Form)
                            If Not TypeOf dlg Is Global.CpG.CpGFiles Then Return False
                            dlg.GetType().GetField("sRef", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dlg, strRef)
@@ -36,6 +34,13 @@ Public Class AnalysisTests
                            btn.PerformClick()
                            Return True
                        End Function
+    End Sub
+
+    ''' <summary>Runs "CpG analysis > Interactive view..." on the main window, answering its CpGFiles dialog.</summary>
+    Public Shared Function Analyse(ByVal strRef As String, ByVal strDir As String) As Form
+        Dim frm As Form = Gui.MyForm("CpG")
+        If Not frm.Visible Then frm.Show()
+        AnswerFiles(strRef, strDir)
         CType(Gui.Member(frm, "miCpG"), MenuItem).PerformClick()
         Return frm
     End Function
