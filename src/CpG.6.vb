@@ -316,6 +316,8 @@ Partial Public Class CpG
 
             'Make CpG round to trip
             intCount = 0
+            ' Starting at -1, the first search begins at index 1, just past the prefix.
+            intPos = -1
             Do
                 intPos += 2 'Add two so it doesn't insert the position in the Cpg base pair
                 ' The search works on an upper-cased copy while calls are written lower case, so
