@@ -435,16 +435,15 @@ NextICount:
         Dim arLabels(colCpG.Count - 1) As String
         Dim Spots(,) As String
         Spots = colCpG.Item("0")
-        ' Blanks the header row's label. Arrays are reference types, so this line and the loop
-        ' below rewrite the labels stored in colCpG, not a copy.
+        ' Blanks the header row's label. Arrays are reference types, so this line rewrites the
+        ' label stored in colCpG; the loop below leaves the stored names as they are.
         Spots(1, 0) = ""
         ' Relies on the collection enumerating in key order "0", "1", ... so that arLabels(i)
         ' lines up with colCpG.Item(i.ToString) in the export loops.
         For Each Spots In colCpG
             ' PadRight(15) keeps Substring(0, 10) from throwing on labels shorter than 10
             ' characters; longer labels are cut to 10.
-            Spots(1, 0) = Spots(1, 0).PadRight(15).Replace("_", "-")
-            arLabels(i) = Spots(1, 0).Substring(0, 10)
+            arLabels(i) = Spots(1, 0).PadRight(15).Replace("_", "-").Substring(0, 10)
             i += 1
         Next
         Return arLabels
