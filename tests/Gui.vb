@@ -57,6 +57,8 @@ Public Module Gui
     End Sub
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
+        ' A form shown again, such as the reused trace viewer, is answered again.
+        colAnswered.RemoveWhere(Function(f) Not f.Visible)
         For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not frm.Visible OrElse Not frm.Modal OrElse colAnswered.Contains(frm) Then Continue For
             colAnswered.Add(frm)
@@ -65,7 +67,7 @@ Public Module Gui
                 Dim btns As MessageBoxButtons = frm.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
                 Dim reply As MsgBoxResult = If(Replies.Count > 0, Replies.Dequeue(), If(btns = MessageBoxButtons.OK OrElse btns = MessageBoxButtons.OKCancel, MsgBoxResult.Ok, MsgBoxResult.Yes))
                 frm.DialogResult = CType(reply, DialogResult)
-            ElseIf frm.GetType().Name = "DialogForm" Then
+            ElseIf frm.GetType().Name = "DialogForm" AndAlso (TypeOf Field(frm, "owner") Is FileDialog OrElse TypeOf Field(frm, "owner") Is FolderBrowserDialog) Then
                 Dim dlg As Object = Field(frm, "owner")
                 Dim strFile As String = If(Files.Count > 0, Files.Dequeue(), Nothing)
                 If strFile Is Nothing Then
