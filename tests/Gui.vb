@@ -17,6 +17,7 @@ Public Module Gui
     ''' <summary>Called with any other modal form; returns True once it has answered it.</summary>
     Public OnDialog As Func(Of Form, Boolean)
     Private ReadOnly colAnswered As New HashSet(Of Form)
+    Private exDialog As Exception
 
     Public Sub Run(ByVal body As Action)
         SyncLock colWork
@@ -31,7 +32,9 @@ Public Module Gui
         Using evDone As New ManualResetEventSlim
             colWork.Add(Sub()
                             Try
+                                exDialog = Nothing
                                 body()
+                                If exDialog IsNot Nothing Then Throw exDialog
                             Catch ex As Exception
                                 exFault = ex
                             Finally
@@ -83,7 +86,13 @@ Public Module Gui
                 ' Posted, so that the dialogs it opens in turn are answered by later ticks.
                 Dim fnDialog As Func(Of Form, Boolean) = OnDialog
                 frm.BeginInvoke(New Action(Sub()
-                                               If Not fnDialog(frm) Then colAnswered.Remove(frm)
+                                               Try
+                                                   If Not fnDialog(frm) Then colAnswered.Remove(frm)
+                                               Catch ex As Exception
+                                                   ' A failed answer closes the dialog, so the test ends with the failure.
+                                                   exDialog = ex
+                                                   frm.Close()
+                                               End Try
                                            End Sub))
             Else
                 colAnswered.Remove(frm)

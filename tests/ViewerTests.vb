@@ -89,9 +89,12 @@ Public Class ViewerTests
     <Fact>
     Public Sub RedrawsPagesMarksAndRereads()
         Dim strFile As String = Path.Combine(Inputs.Folder(), "low.scf")
-        Inputs.WriteScf(strFile, Inputs.Channels(Read, 0.35))
+        ' Twice the read: 4840 scans fill more than the three panels, so it can be paged.
+        Inputs.WriteScf(strFile, Inputs.Channels(Read & Read, 0.35))
         View(strFile, Sub(tp)
                           Dim P1 As PictureBox = Gui.Member(tp, "P1")
+                          CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 1
+                          Click(tp, "btnRedraw")
                           Dim imgFirst As Image = P1.Image
                           Gui.Member(tp, "Pic_MouseDown1", P1, New MouseEventArgs(MouseButtons.Left, 1, P1.Width - 5, 10, 0))
                           Assert.Equal(1, Gui.Member(tp, "PicImage"))
@@ -107,7 +110,7 @@ Public Class ViewerTests
                           Assert.True(CType(Gui.Member(tp, "miScan"), MenuItem).Checked AndAlso Not CType(Gui.Member(tp, "miNone"), MenuItem).Checked)
                           Click(tp, "miStats")
                           Assert.StartsWith("A: average peak height = ", Gui.Messages.Last())
-                          Assert.StartsWith(Gui.Member(tp, "Get_Sequence", True), Read)
+                          Assert.StartsWith(Gui.Member(tp, "Get_Sequence", True), Read & Read)
                           ' Every peak of this trace lies under a cut off of 300.
                           CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "300"
                           Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
@@ -115,6 +118,9 @@ Public Class ViewerTests
                           Assert.Equal("", Gui.Member(tp, "Get_Sequence", True))
                           Click(tp, "miVisualStats")
                           Click(tp, "miNone")
+                          CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 0
+                          CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "20"
+                          Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
                       End Sub)
     End Sub
 

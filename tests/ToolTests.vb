@@ -1,0 +1,89 @@
+Public Class ToolTests
+    Private Shared Sub Click(ByVal frm As Form, ByVal strItem As String)
+        Dim item As Object = Gui.Member(frm, strItem)
+        item.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub PrimerDesignSavesAPrimerAndTestsItsHairpin()
+        Dim strTop As String = Inputs.Folder()
+        Dim strRef As String = Path.Combine(strTop, "ref.txt")
+        ' A self-complementary 20-mer at 100 (0-based), unchanged by the C to T conversion.
+        Const strPalindrome As String = "AAAAATTTTTAAAAATTTTT"
+        Inputs.WriteText(strRef, Inputs.Reference.Substring(0, 100) & strPalindrome & Inputs.Reference.Substring(100))
+        Dim strPrimers As String = Path.Combine(strTop, "primers.txt")
+        File.WriteAllText(strPrimers, "earlier" & vbCrLf)
+        Dim strTitle As String = Nothing, strReport As String = Nothing
+        Gui.Run(Sub()
+                    Dim frm As Form = Gui.MyForm("CpG")
+                    If Not frm.Visible Then frm.Show()
+                    Gui.OnDialog = Function(dlg As Form)
+                                       If TypeOf dlg Is Global.CpG.PrimerFile Then
+                                           Gui.Files.Enqueue(strRef)
+                                           Click(dlg, "btnRef")
+                                           CType(Gui.Member(dlg, "rbodCtodT"), RadioButton).Checked = True
+                                           Click(dlg, "OK_Button")
+                                       ElseIf TypeOf dlg Is Global.CpG.CpG_Primer Then
+                                           Gui.Member(dlg, "p_MouseUp", Nothing, New MouseEventArgs(MouseButtons.Left, 1, 9 + 99 * 9, 5, 0))
+                                           strTitle = dlg.Text
+                                           CType(Gui.Member(dlg, "txtLength"), TextBox).Text = "x"
+                                           Assert.Equal("20", CType(Gui.Member(dlg, "txtLength"), TextBox).Text)
+                                           Gui.Files.Enqueue(strPrimers)
+                                           Click(dlg, "btnSave")
+                                           Click(dlg, "btnTest")
+                                           dlg.Close()
+                                       ElseIf TypeOf dlg Is Global.CpG.Answer Then
+                                           strReport = CType(Gui.Member(dlg, "txtAnswer"), TextBoxBase).Text
+                                           dlg.Close()
+                                       Else
+                                           Return False
+                                       End If
+                                       Return True
+                                   End Function
+                    CType(Gui.Member(frm, "miCpGPrimer"), MenuItem).PerformClick()
+                End Sub)
+        Assert.Equal("Bisulpite primer design: Tm = 36 for " & strPalindrome, strTitle)
+        Assert.Equal({"earlier", "Name?" & vbTab & "Starting at: 100" & vbTab & "Primer length: 20" & vbTab & "Forward direction" & vbTab & "Tm: 36" & vbTab & strPalindrome}, File.ReadAllLines(strPrimers))
+        Assert.StartsWith("Self-anealing:", strReport)
+        Assert.Contains(strPalindrome & vbCrLf & New String("|"c, 20) & vbCrLf, strReport)
+        Assert.Contains("Homology at position: 101  on the sense strand.", strReport)
+    End Sub
+
+    <Fact>
+    Public Sub BisulphiteTreatWritesEachConversion()
+        Dim strTop As String = Inputs.Folder()
+        Dim strRef As String = Path.Combine(strTop, "ref.txt")
+        Inputs.WriteText(strRef, "acgcc" & vbCrLf & "GCGG")
+        Dim strOptions As String() = {"rboC_To_T_and_CG", "rboC_To_T_but_No_CG", "rboG_To_A_and_CG", "rboG_To_A_but_Not_CG"}
+        Gui.Run(Sub()
+                    Dim frm As Form = Gui.MyForm("CpG")
+                    If Not frm.Visible Then frm.Show()
+                    Gui.OnDialog = Function(dlg As Form)
+                                       If Not TypeOf dlg Is Global.CpG.Convert_Seq Then Return False
+                                       Gui.Files.Enqueue(strRef)
+                                       Click(dlg, "btnSelect")
+                                       For Each strOption As String In strOptions
+                                           CType(Gui.Member(dlg, strOption), RadioButton).Checked = True
+                                           Gui.Files.Enqueue(Path.Combine(strTop, strOption & ".txt"))
+                                           Click(dlg, "OK_Button")
+                                       Next
+                                       Click(dlg, "Cancel_Button")
+                                       Return True
+                                   End Function
+                    CType(Gui.Member(frm, "miConvert"), MenuItem).PerformClick()
+                End Sub)
+        Dim strExpected As String() = {"ATGTTGTGG", "ACGTCGCGG", "ACACCACAA", "ACGCCGCGA"}
+        For i As Integer = 0 To 3
+            Assert.Equal(strExpected(i), File.ReadAllText(Path.Combine(strTop, strOptions(i) & ".txt")))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PrimerRulesMeltingPointAndReverseStrand()
+        Dim frm As New Global.CpG.CpG_Primer()
+        Assert.Equal(560, Gui.Member(frm, "Tm", "GCGCGCGCGCATATATATAT"))
+        Assert.Equal(360, Gui.Member(frm, "Tm", "AAAAATTTTTAAAAATTTTT"))
+        Assert.Equal("GT", frm.DNARev("ac"))
+        Assert.Equal("NRMSV", frm.DNARev("bsKYx"))
+    End Sub
+End Class
