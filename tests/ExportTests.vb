@@ -112,6 +112,29 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub SavingOverAFileAsksFirst()
+        Dim strRef As String = Nothing
+        Dim strDir As String = AnalysisTests.MakeRun(strRef)
+        Dim strFile As String = Path.Combine(strDir, "..", "calls.txt")
+        File.WriteAllText(strFile, "old")
+        Gui.Run(Sub()
+                    Dim frm As Form = AnalysisTests.Analyse(strRef, strDir)
+                    Gui.Files.Enqueue(strFile)
+                    Gui.Replies.Enqueue(MsgBoxResult.Cancel)
+                    Toggle(frm, "miText")
+                    Assert.Equal("old", File.ReadAllText(strFile))
+                    ' No asks for a name again.
+                    Gui.Files.Enqueue(strFile)
+                    Gui.Files.Enqueue(strFile)
+                    Gui.Replies.Enqueue(MsgBoxResult.No)
+                    Gui.Replies.Enqueue(MsgBoxResult.Yes)
+                    Toggle(frm, "miText")
+                    Assert.Equal(3, Gui.Messages.Where(Function(m) m = "Do you want to overwrite this file?").Count())
+                End Sub)
+        Assert.StartsWith("1" & vbTab & "2", File.ReadAllText(strFile))
+    End Sub
+
+    <Fact>
     Public Sub TextFileHoldsTheCallsAndTheNumberedReference()
         Dim strOut As String = Export(Sub(frm, save)
                                           Toggle(frm, "miLabels")
