@@ -9,11 +9,7 @@ Public Class AnalysisTests
 
     ''' <summary>A reference beside a folder of reads: a.ab1, b.abd, c.scf, d.rsd (a reverse read), e.txt, f.seq, read i carrying Patterns(i).</summary>
     Public Shared Function MakeRun(ByRef strRef As String) As String
-        Dim strTop As String = Inputs.Folder()
-        strRef = Path.Combine(strTop, "ref.txt")
-        Inputs.WriteText(strRef, Inputs.Reference)
-        Dim strDir As String = Path.Combine(strTop, "reads")
-        Directory.CreateDirectory(strDir)
+        Dim strDir As String = Inputs.RunFolder(strRef)
         Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Inputs.Bisulphite(Patterns(0))))
         Inputs.WriteAbi(Path.Combine(strDir, "b.abd"), Inputs.Channels(Inputs.Bisulphite(Patterns(1))))
         Inputs.WriteScf(Path.Combine(strDir, "c.scf"), Inputs.Channels(Inputs.Bisulphite(Patterns(2))))
@@ -38,10 +34,9 @@ Public Class AnalysisTests
 
     ''' <summary>Runs "CpG analysis > Interactive view..." on the main window, answering its CpGFiles dialog.</summary>
     Public Shared Function Analyse(ByVal strRef As String, ByVal strDir As String) As Form
-        Dim frm As Form = Gui.MyForm("CpG")
-        If Not frm.Visible Then frm.Show()
+        Dim frm As Form = Gui.MainWindow()
         AnswerFiles(strRef, strDir)
-        CType(Gui.Member(frm, "miCpG"), MenuItem).PerformClick()
+        Gui.Click(frm, "miCpG")
         Return frm
     End Function
 
@@ -89,11 +84,11 @@ Public Class AnalysisTests
                     Assert.StartsWith("No CG dinucleotide was found in the reference sequence.", Gui.Messages.Last())
                     Gui.OnDialog = Function(dlg As Form)
                                        Gui.Files.Enqueue(strDir)
-                                       CType(Gui.Member(dlg, "btnFolder"), Button).PerformClick()
-                                       CType(Gui.Member(dlg, "Cancel_Button"), Button).PerformClick()
+                                       Gui.Click(dlg, "btnFolder")
+                                       Gui.Click(dlg, "Cancel_Button")
                                        Return True
                                    End Function
-                    CType(Gui.Member(frm, "miCpG"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miCpG")
                     Assert.StartsWith("This folder contains both AB1 and SEQ files for the same sequence", Gui.Messages.Last())
                 End Sub)
     End Sub
@@ -118,7 +113,7 @@ Public Class AnalysisTests
                                            dlg.Close()
                                        ElseIf TypeOf dlg Is Global.CpG.Answer OrElse TypeOf dlg Is Global.CpG.SNPImage Then
                                            Gui.Files.Enqueue(If(TypeOf dlg Is Global.CpG.Answer, strText, strImage))
-                                           CType(Gui.Member(dlg, "btnSave"), Button).PerformClick()
+                                           Gui.Click(dlg, "btnSave")
                                            dlg.Close()
                                        Else
                                            Return False
@@ -143,20 +138,17 @@ Public Class AnalysisTests
                            If Not TypeOf dlg Is Global.CpG.Input_Form Then Return False
                            For Each strValue As String In strValues
                                CType(Gui.Member(dlg, "txtValue"), TextBox).Text = strValue
-                               CType(Gui.Member(dlg, "btnOK"), Button).PerformClick()
+                               Gui.Click(dlg, "btnOK")
                            Next
                            Return True
                        End Function
-        CType(Gui.Member(frm, strMenu), MenuItem).PerformClick()
+        Gui.Click(frm, strMenu)
     End Sub
 
     <Fact>
     Public Sub AlignmentOptionsChangeTheNextRun()
-        Dim strTop As String = Inputs.Folder()
-        Dim strRef As String = Path.Combine(strTop, "ref.txt")
-        Inputs.WriteText(strRef, Inputs.Reference)
-        Dim strDir As String = Path.Combine(strTop, "reads")
-        Directory.CreateDirectory(strDir)
+        Dim strRef As String = Nothing
+        Dim strDir As String = Inputs.RunFolder(strRef)
         Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Inputs.Bisulphite(Patterns(0))))
         Inputs.WriteScf(Path.Combine(strDir, "c.scf"), Inputs.Channels(Inputs.Bisulphite(Patterns(2)), 0.35))
         ' About 40% of this read aligns: kept at the default minimum score of 20, refused at 50.
@@ -167,10 +159,10 @@ Public Class AnalysisTests
                     Dim tp As Form = Gui.Member(frm, "frmMain")
                     Assert.Equal({"a.ab1", "c.scf", "s.txt"}, Grid(frm).Keys.ToArray())
                     ' a.ab1 holds processed data only, which the raw reader cannot read.
-                    CType(Gui.Member(frm, "miABI_Raw"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miABI_Raw")
                     Analyse(strRef, strDir)
                     Assert.Equal({"c.scf", "s.txt"}, Grid(frm).Keys.ToArray())
-                    CType(Gui.Member(frm, "miABI_Raw"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miABI_Raw")
                     ' c.scf peaks lie under 300.
                     Enter(frm, "miCutOff", "300")
                     Analyse(strRef, strDir)
@@ -181,9 +173,9 @@ Public Class AnalysisTests
                     Enter(frm, "miWord", "16", "15")
                     Assert.Equal("You must enter a whole number from 6 to 15.", Gui.Messages.Last())
                     Assert.Equal(15, Gui.Member(tp, "iWord"))
-                    CType(Gui.Member(frm, "mihighmethlyation"), MenuItem).PerformClick()
+                    Gui.Click(frm, "mihighmethlyation")
                     Assert.False(Gui.Member(tp, "gWithCpG"))
-                    CType(Gui.Member(frm, "mihighmethlyation"), MenuItem).PerformClick()
+                    Gui.Click(frm, "mihighmethlyation")
                     Enter(frm, "miWord", "10")
                     Enter(frm, "miMinAlign", "20")
                     Enter(frm, "miCutOff", "20")

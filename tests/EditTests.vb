@@ -4,20 +4,15 @@ Public Class EditTests
         Return String.Join(",", Enumerable.Range(1, ar.GetUpperBound(1)).Select(Function(j) ar(2, j)))
     End Function
 
-    Private Shared Sub Click(ByVal frm As Form, ByVal strItem As String)
-        Dim item As Object = Gui.Member(frm, strItem)
-        item.PerformClick()
-    End Sub
-
     <Fact>
     Public Sub EditsAreMadeSavedClearedAndReopened()
         Dim strRef As String = Nothing
         Dim strDir As String = AnalysisTests.MakeRun(strRef)
         Gui.Run(Sub()
                     Dim frm As Form = AnalysisTests.Analyse(strRef, strDir)
-                    Click(frm, "miEdit")
+                    Gui.Click(frm, "miEdit")
                     AnalysisTests.ClickCell(frm, MouseButtons.Left, 2, 1)
-                    Click(frm, "cmiCpG")
+                    Gui.Click(frm, "cmiCpG")
                     Gui.OnDialog = Function(dlg As Form)
                                        Click(dlg, If(TypeOf dlg Is Global.CpG.SNPImage, "cmiTpG", "cmiCpA"))
                                        Return True
@@ -26,12 +21,12 @@ Public Class EditTests
                     AnalysisTests.ClickCell(frm, MouseButtons.Right, 1, 5)
                     Assert.Equal("CG,CG,TG,TG,CG", Edits(frm, 1))
                     Assert.Equal("CA,TG,TG,TG,CG", Edits(frm, 5))
-                    Click(frm, "miEditSave")
+                    Gui.Click(frm, "miEditSave")
                     Assert.Equal("The file was saved as 'ref.edi'", Gui.Messages.Last())
-                    Click(frm, "miEditClear")
+                    Gui.Click(frm, "miEditClear")
                     Assert.Equal("CG,TG,CG,TG,CG", Edits(frm, 1))
                     AnalysisTests.Analyse(strRef, strDir)
-                    Click(frm, "miOpenedits")
+                    Gui.Click(frm, "miOpenedits")
                     Assert.Equal("CG,CG,TG,TG,CG", Edits(frm, 1))
                     Assert.Equal("CA,TG,TG,TG,CG", Edits(frm, 5))
                     Assert.Equal("TG,CG,TG,CG,TG", Edits(frm, 4))
@@ -47,7 +42,7 @@ Public Class EditTests
         Dim strSave As String = Path.Combine(strDir, "..", "consensus.txt")
         Gui.Run(Sub()
                     Dim frm As Form = AnalysisTests.Analyse(strRef, strDir)
-                    Click(frm, "miCon")
+                    Gui.Click(frm, "miCon")
                     For intSite As Integer = 1 To 6
                         AnalysisTests.ClickCell(frm, MouseButtons.Left, intSite, 1)
                     Next
@@ -55,7 +50,7 @@ Public Class EditTests
                     ' The consensus row lies under the six reads: a click there blanks the site.
                     AnalysisTests.ClickCell(frm, MouseButtons.Left, 4, 7)
                     Gui.Files.Enqueue(strSave)
-                    Click(frm, "miSaveCon")
+                    Gui.Click(frm, "miSaveCon")
                     Assert.Equal("The consensus sequence consists seems to contain at least one gap," & vbCrLf & "do you want to save this consensus?", Gui.Messages.Last())
                 End Sub)
         Dim strCalls As String() = {"nn", "cg", "cg", "nn", "tg", "cg"}

@@ -12,15 +12,23 @@ Public Class ExportTests
                     Dim frm As Form = AnalysisTests.Analyse(strRef, strDir)
                     body(frm, Sub(strItem As String, strFile As String)
                                   Gui.Files.Enqueue(Path.Combine(strOut, strFile))
-                                  CType(Gui.Member(frm, strItem), MenuItem).PerformClick()
+                                  Gui.Click(frm, strItem)
                               End Sub)
                 End Sub)
         Return strOut
     End Function
 
-    Private Shared Sub Toggle(ByVal frm As Form, ByVal strItem As String)
-        CType(Gui.Member(frm, strItem), MenuItem).PerformClick()
-    End Sub
+    ''' <summary>Saves each of the three styles as strExt, then again with labels, named style.ext and style_labels.ext.</summary>
+    Private Shared Function ExportStyles(ByVal strExt As String) As String
+        Return Export(Sub(frm, save)
+                          For Each strSuffix As String In {"", "_labels"}
+                              For Each strStyle As String In Styles
+                                  save(strStyle, strStyle & strSuffix & "." & strExt)
+                              Next
+                              Gui.Click(frm, "miLabels")
+                          Next
+                      End Sub)
+    End Function
 
     <Fact>
     Public Sub BitmapsShowTheCallsAndFollowTheOptions()
@@ -29,21 +37,20 @@ Public Class ExportTests
                                               save(strStyle, strStyle & ".png")
                                           Next
                                           save("miImage", "squares.bmp")
-                                          Toggle(frm, "miLabels")
+                                          Gui.Click(frm, "miLabels")
                                           For Each strStyle As String In Styles
                                               save(strStyle, strStyle & "_labels.png")
                                           Next
-                                          Toggle(frm, "miLabels")
-                                          Toggle(frm, "miTwoColours")
+                                          Gui.Click(frm, "miLabels")
+                                          Gui.Click(frm, "miTwoColours")
                                           save("miImage", "two.png")
-                                          Toggle(frm, "miTwoColours")
+                                          Gui.Click(frm, "miTwoColours")
                                           ' Site 2 of a.ab1 edited from TG to CG.
                                           AnalysisTests.ClickCell(frm, MouseButtons.Left, 2, 1)
-                                          Dim item As Object = Gui.Member(frm, "cmiCpG")
-                                          item.PerformClick()
-                                          Toggle(frm, "miImageEdits")
+                                          Gui.Click(frm, "cmiCpG")
+                                          Gui.Click(frm, "miImageEdits")
                                           save("miImage", "edited.png")
-                                          Toggle(frm, "miImageEdits")
+                                          Gui.Click(frm, "miImageEdits")
                                       End Sub)
         For Each strStyle As String In Styles
             Using plain As New Bitmap(Path.Combine(strOut, strStyle & ".png")), labelled As New Bitmap(Path.Combine(strOut, strStyle & "_labels.png"))
@@ -65,16 +72,7 @@ Public Class ExportTests
 
     <Fact>
     Public Sub SvgFilesDrawTheCalls()
-        Dim strOut As String = Export(Sub(frm, save)
-                                          For Each strStyle As String In Styles
-                                              save(strStyle, strStyle & ".svg")
-                                          Next
-                                          Toggle(frm, "miLabels")
-                                          For Each strStyle As String In Styles
-                                              save(strStyle, strStyle & "_labels.svg")
-                                          Next
-                                          Toggle(frm, "miLabels")
-                                      End Sub)
+        Dim strOut As String = ExportStyles("svg")
         For Each strStyle As String In Styles
             For Each strFile As String In {strStyle & ".svg", strStyle & "_labels.svg"}
                 Dim doc As XDocument = XDocument.Load(Path.Combine(strOut, strFile))
@@ -89,16 +87,7 @@ Public Class ExportTests
 
     <Fact>
     Public Sub PowerPointSlidesHoldAShapePerCall()
-        Dim strOut As String = Export(Sub(frm, save)
-                                          For Each strStyle As String In Styles
-                                              save(strStyle, strStyle & ".ppt")
-                                          Next
-                                          Toggle(frm, "miLabels")
-                                          For Each strStyle As String In Styles
-                                              save(strStyle, strStyle & "_labels.ppt")
-                                          Next
-                                          Toggle(frm, "miLabels")
-                                      End Sub)
+        Dim strOut As String = ExportStyles("ppt")
         For Each strStyle As String In Styles
             For Each strFile As String In {strStyle & ".ppt", strStyle & "_labels.ppt"}
                 Dim shapes As String()() = File.ReadAllLines(Path.Combine(strOut, strFile)).Skip(1).Select(Function(l) l.Split(vbTab)).ToArray()
@@ -121,14 +110,14 @@ Public Class ExportTests
                     Dim frm As Form = AnalysisTests.Analyse(strRef, strDir)
                     Gui.Files.Enqueue(strFile)
                     Gui.Replies.Enqueue(MsgBoxResult.Cancel)
-                    Toggle(frm, "miText")
+                    Gui.Click(frm, "miText")
                     Assert.Equal("old", File.ReadAllText(strFile))
                     ' No asks for a name again.
                     Gui.Files.Enqueue(strFile)
                     Gui.Files.Enqueue(strFile)
                     Gui.Replies.Enqueue(MsgBoxResult.No)
                     Gui.Replies.Enqueue(MsgBoxResult.Yes)
-                    Toggle(frm, "miText")
+                    Gui.Click(frm, "miText")
                     Assert.Equal(3, Gui.Messages.Where(Function(m) m = "Do you want to overwrite this file?").Count())
                 End Sub)
         Assert.StartsWith("1" & vbTab & "2", File.ReadAllText(strFile))
@@ -137,10 +126,10 @@ Public Class ExportTests
     <Fact>
     Public Sub TextFileHoldsTheCallsAndTheNumberedReference()
         Dim strOut As String = Export(Sub(frm, save)
-                                          Toggle(frm, "miLabels")
+                                          Gui.Click(frm, "miLabels")
                                           save("miImage", "squares.png")
                                           save("miText", "calls.txt")
-                                          Toggle(frm, "miLabels")
+                                          Gui.Click(frm, "miLabels")
                                       End Sub)
         Dim strLines As String() = File.ReadAllText(Path.Combine(strOut, "calls.txt")).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal("1" & vbTab & "2" & vbTab & "3" & vbTab & "4" & vbTab & "5" & vbTab, strLines(0))

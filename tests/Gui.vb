@@ -108,12 +108,20 @@ Public Module Gui
         Return t.GetField(strName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
     End Function
 
-    ''' <summary>The program's default instance of a form, My.Forms.X, as the program itself reaches it.</summary>
-    Public Function MyForm(ByVal strName As String) As Form
+    ''' <summary>The program's main window, its default instance My.Forms.CpG, shown as at start.</summary>
+    Public Function MainWindow() As Form
         Dim asm As Assembly = GetType(Global.CpG.CpG).Assembly
         Dim objForms As Object = asm.GetType("CpG.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Return objForms.GetType().GetProperty(strName).GetValue(objForms)
+        Dim frm As Form = objForms.GetType().GetProperty("CpG").GetValue(objForms)
+        If Not frm.Visible Then frm.Show()
+        Return frm
     End Function
+
+    ''' <summary>Clicks a named menu item or button of a form, as the user would.</summary>
+    Public Sub Click(ByVal frm As Form, ByVal strItem As String)
+        Dim item As Object = Member(frm, strItem)
+        item.PerformClick()
+    End Sub
 
     ''' <summary>A private member of the program's own code: a field's value, or a method's result.</summary>
     Public Function Member(ByVal obj As Object, ByVal strName As String, ParamArray args() As Object) As Object

@@ -42,6 +42,14 @@ Public Module Inputs
         Return strDir
     End Function
 
+    ''' <summary>A folder holding the reference, ref.txt, and an empty reads folder beside it, which is returned.</summary>
+    Public Function RunFolder(ByRef strRef As String) As String
+        Dim strTop As String = Folder()
+        strRef = Path.Combine(strTop, "ref.txt")
+        WriteText(strRef, Reference)
+        Return Directory.CreateDirectory(Path.Combine(strTop, "reads")).FullName
+    End Function
+
     Public Sub WriteText(ByVal strFile As String, ByVal strSeq As String)
         File.WriteAllText(strFile, ">" & Path.GetFileName(strFile) & vbCrLf & strSeq & vbCrLf)
     End Sub

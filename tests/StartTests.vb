@@ -2,8 +2,7 @@ Public Class StartTests
     <Fact>
     Public Sub MainWindowOpensWithItsMenus()
         Gui.Run(Sub()
-                    Dim frm As Form = Gui.MyForm("CpG")
-                    frm.Show()
+                    Dim frm As Form = Gui.MainWindow()
                     Application.DoEvents()
                     Assert.NotNull(Gui.Member(frm, "frmMain"))
                     Dim strMenus As String = String.Join(",", CType(frm.Menu, MainMenu).MenuItems.Cast(Of MenuItem).Select(Function(mi) mi.Text.Replace("&", "")))

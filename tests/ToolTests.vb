@@ -1,9 +1,4 @@
 Public Class ToolTests
-    Private Shared Sub Click(ByVal frm As Form, ByVal strItem As String)
-        Dim item As Object = Gui.Member(frm, strItem)
-        item.PerformClick()
-    End Sub
-
     <Fact>
     Public Sub PrimerDesignSavesAPrimerAndTestsItsHairpin()
         Dim strTop As String = Inputs.Folder()
@@ -15,22 +10,21 @@ Public Class ToolTests
         File.WriteAllText(strPrimers, "earlier" & vbCrLf)
         Dim strTitle As String = Nothing, strReport As String = Nothing
         Gui.Run(Sub()
-                    Dim frm As Form = Gui.MyForm("CpG")
-                    If Not frm.Visible Then frm.Show()
+                    Dim frm As Form = Gui.MainWindow()
                     Gui.OnDialog = Function(dlg As Form)
                                        If TypeOf dlg Is Global.CpG.PrimerFile Then
                                            Gui.Files.Enqueue(strRef)
-                                           Click(dlg, "btnRef")
+                                           Gui.Click(dlg, "btnRef")
                                            CType(Gui.Member(dlg, "rbodCtodT"), RadioButton).Checked = True
-                                           Click(dlg, "OK_Button")
+                                           Gui.Click(dlg, "OK_Button")
                                        ElseIf TypeOf dlg Is Global.CpG.CpG_Primer Then
                                            Gui.Member(dlg, "p_MouseUp", Nothing, New MouseEventArgs(MouseButtons.Left, 1, 9 + 99 * 9, 5, 0))
                                            strTitle = dlg.Text
                                            CType(Gui.Member(dlg, "txtLength"), TextBox).Text = "x"
                                            Assert.Equal("20", CType(Gui.Member(dlg, "txtLength"), TextBox).Text)
                                            Gui.Files.Enqueue(strPrimers)
-                                           Click(dlg, "btnSave")
-                                           Click(dlg, "btnTest")
+                                           Gui.Click(dlg, "btnSave")
+                                           Gui.Click(dlg, "btnTest")
                                            dlg.Close()
                                        ElseIf TypeOf dlg Is Global.CpG.Answer Then
                                            strReport = CType(Gui.Member(dlg, "txtAnswer"), TextBoxBase).Text
@@ -40,7 +34,7 @@ Public Class ToolTests
                                        End If
                                        Return True
                                    End Function
-                    CType(Gui.Member(frm, "miCpGPrimer"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miCpGPrimer")
                 End Sub)
         Assert.Equal("Bisulpite primer design: Tm = 36 for " & strPalindrome, strTitle)
         Assert.Equal({"earlier", "Name?" & vbTab & "Starting at: 100" & vbTab & "Primer length: 20" & vbTab & "Forward direction" & vbTab & "Tm: 36" & vbTab & strPalindrome}, File.ReadAllLines(strPrimers))
@@ -56,21 +50,20 @@ Public Class ToolTests
         Inputs.WriteText(strRef, "acgcc" & vbCrLf & "GCGG")
         Dim strOptions As String() = {"rboC_To_T_and_CG", "rboC_To_T_but_No_CG", "rboG_To_A_and_CG", "rboG_To_A_but_Not_CG"}
         Gui.Run(Sub()
-                    Dim frm As Form = Gui.MyForm("CpG")
-                    If Not frm.Visible Then frm.Show()
+                    Dim frm As Form = Gui.MainWindow()
                     Gui.OnDialog = Function(dlg As Form)
                                        If Not TypeOf dlg Is Global.CpG.Convert_Seq Then Return False
                                        Gui.Files.Enqueue(strRef)
-                                       Click(dlg, "btnSelect")
+                                       Gui.Click(dlg, "btnSelect")
                                        For Each strOption As String In strOptions
                                            CType(Gui.Member(dlg, strOption), RadioButton).Checked = True
                                            Gui.Files.Enqueue(Path.Combine(strTop, strOption & ".txt"))
-                                           Click(dlg, "OK_Button")
+                                           Gui.Click(dlg, "OK_Button")
                                        Next
-                                       Click(dlg, "Cancel_Button")
+                                       Gui.Click(dlg, "Cancel_Button")
                                        Return True
                                    End Function
-                    CType(Gui.Member(frm, "miConvert"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miConvert")
                 End Sub)
         Dim strExpected As String() = {"ATGTTGTGG", "ACGTCGCGG", "ACACCACAA", "ACGCCGCGA"}
         For i As Integer = 0 To 3

@@ -6,8 +6,7 @@ Public Class ViewerTests
     ''' <summary>Opens strFile with "Tools > View a trace..." and runs body on the viewer while it is shown.</summary>
     Private Shared Sub View(ByVal strFile As String, ByVal body As Action(Of Form))
         Gui.Run(Sub()
-                    Dim frm As Form = Gui.MyForm("CpG")
-                    If Not frm.Visible Then frm.Show()
+                    Dim frm As Form = Gui.MainWindow()
                     Gui.Files.Enqueue(strFile)
                     Gui.OnDialog = Function(dlg As Form)
                                        If Not TypeOf dlg Is Global.CpG.TracePicture Then Return False
@@ -18,13 +17,8 @@ Public Class ViewerTests
                                        End Try
                                        Return True
                                    End Function
-                    CType(Gui.Member(frm, "miTrace"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miTrace")
                 End Sub)
-    End Sub
-
-    Private Shared Sub Click(ByVal frm As Form, ByVal strItem As String)
-        Dim item As Object = Gui.Member(frm, strItem)
-        item.PerformClick()
     End Sub
 
     <Fact>
@@ -48,9 +42,9 @@ Public Class ViewerTests
         ' The viewer's own File > Open, then a cancelled one.
         View(Path.Combine(strDir, "a.ab1"), Sub(tp)
                                                 Gui.Files.Enqueue(Path.Combine(strDir, "c.scf"))
-                                                Click(tp, "miOpen")
+                                                Gui.Click(tp, "miOpen")
                                                 Assert.Equal("SCF trace of c.scf", tp.Text)
-                                                Click(tp, "miOpen")
+                                                Gui.Click(tp, "miOpen")
                                                 Assert.Equal("Could not find the file.", Gui.Messages.Last())
                                             End Sub)
     End Sub
@@ -64,14 +58,14 @@ Public Class ViewerTests
         View(Path.Combine(strDir, "a.ab1"), Sub(tp)
                                                 strCalls = Gui.Member(tp, "Get_Sequence", True)
                                                 Gui.Files.Enqueue(Path.Combine(strDir, "clipped.txt"))
-                                                Click(tp, "miSave")
-                                                Click(tp, "miClip")
+                                                Gui.Click(tp, "miSave")
+                                                Gui.Click(tp, "miClip")
                                                 Gui.Files.Enqueue(Path.Combine(strDir, "whole.txt"))
-                                                Click(tp, "miSave")
+                                                Gui.Click(tp, "miSave")
                                                 Assert.Equal(Gui.Member(tp, "Get_Sequence", False), File.ReadAllText(Path.Combine(strDir, "whole.txt")))
-                                                Click(tp, "miClip")
+                                                Gui.Click(tp, "miClip")
                                                 Gui.Files.Enqueue(strSaved)
-                                                Click(tp, "miSaveSCF")
+                                                Gui.Click(tp, "miSaveSCF")
                                                 Gui.Files.Enqueue(Path.Combine(strDir, "panel.bmp"))
                                                 Gui.Member(tp, "Pic_MouseDown1", Gui.Member(tp, "P2"), New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
                                             End Sub)
@@ -94,7 +88,7 @@ Public Class ViewerTests
         View(strFile, Sub(tp)
                           Dim P1 As PictureBox = Gui.Member(tp, "P1")
                           CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 1
-                          Click(tp, "btnRedraw")
+                          Gui.Click(tp, "btnRedraw")
                           Dim imgFirst As Image = P1.Image
                           Gui.Member(tp, "Pic_MouseDown1", P1, New MouseEventArgs(MouseButtons.Left, 1, P1.Width - 5, 10, 0))
                           Assert.Equal(1, Gui.Member(tp, "PicImage"))
@@ -103,21 +97,21 @@ Public Class ViewerTests
                           Assert.Same(imgFirst, P1.Image)
                           CType(Gui.Member(tp, "txtStart"), TextBox).Text = "600"
                           CType(Gui.Member(tp, "txtStop"), TextBox).Text = "1800"
-                          Click(tp, "miScan")
-                          Click(tp, "miVisualStats")
-                          Click(tp, "btnRedraw")
+                          Gui.Click(tp, "miScan")
+                          Gui.Click(tp, "miVisualStats")
+                          Gui.Click(tp, "btnRedraw")
                           Assert.NotSame(imgFirst, P1.Image)
                           Assert.True(CType(Gui.Member(tp, "miScan"), MenuItem).Checked AndAlso Not CType(Gui.Member(tp, "miNone"), MenuItem).Checked)
-                          Click(tp, "miStats")
+                          Gui.Click(tp, "miStats")
                           Assert.StartsWith("A: average peak height = ", Gui.Messages.Last())
                           Assert.StartsWith(Gui.Member(tp, "Get_Sequence", True), Read & Read)
                           ' Every peak of this trace lies under a cut off of 300.
                           CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "300"
                           Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
-                          Click(tp, "btnReRead")
+                          Gui.Click(tp, "btnReRead")
                           Assert.Equal("", Gui.Member(tp, "Get_Sequence", True))
-                          Click(tp, "miVisualStats")
-                          Click(tp, "miNone")
+                          Gui.Click(tp, "miVisualStats")
+                          Gui.Click(tp, "miNone")
                           CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 0
                           CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "20"
                           Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
@@ -132,11 +126,11 @@ Public Class ViewerTests
         Dim intPdfs As Integer = If(Directory.Exists(strPdfDir), Directory.GetFiles(strPdfDir, "*.pdf").Length, 0)
         Dim intPages As Integer
         View(strFile, Sub(tp)
-                          Click(tp, "miLandscape")
+                          Gui.Click(tp, "miLandscape")
                           Dim pd As New PrintDocument With {.PrintController = New PreviewPrintController}
                           pd.DefaultPageSettings = Gui.Member(tp, "psObj")
                           Assert.True(pd.DefaultPageSettings.Landscape)
-                          Click(tp, "miPortrait")
+                          Gui.Click(tp, "miPortrait")
                           AddHandler pd.PrintPage, Sub(sender, e) Gui.Member(tp, "pb_Print", sender, e)
                           pd.Print()
                           intPages = CType(pd.PrintController, PreviewPrintController).GetPreviewPageInfo().Length
@@ -148,8 +142,8 @@ Public Class ViewerTests
                                              End If
                                              Return True
                                          End Function
-                          Click(tp, "miPrintP")
-                          Click(tp, "miPrint")
+                          Gui.Click(tp, "miPrintP")
+                          Gui.Click(tp, "miPrint")
                           Assert.Empty(Gui.Messages.Where(Function(m) m.Contains("printer")))
                       End Sub)
         Assert.True(intPages >= 1)

@@ -3,18 +3,14 @@ Imports System.Text.RegularExpressions
 Public Class WebTests
     <Fact>
     Public Sub WebViewWritesThePageAndItsImages()
-        Dim strTop As String = Inputs.Folder()
-        Dim strRef As String = Path.Combine(strTop, "ref.txt")
-        Inputs.WriteText(strRef, Inputs.Reference)
-        Dim strDir As String = Path.Combine(strTop, "reads")
-        Directory.CreateDirectory(strDir)
+        Dim strRef As String = Nothing
+        Dim strDir As String = Inputs.RunFolder(strRef)
         Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Inputs.Bisulphite(AnalysisTests.Patterns(0))))
         Inputs.WriteScf(Path.Combine(strDir, "c.scf"), Inputs.Channels(Inputs.Reverse(Inputs.Bisulphite(AnalysisTests.Patterns(2)))))
         Gui.Run(Sub()
-                    Dim frm As Form = Gui.MyForm("CpG")
-                    If Not frm.Visible Then frm.Show()
+                    Dim frm As Form = Gui.MainWindow()
                     AnalysisTests.AnswerFiles(strRef, strDir)
-                    CType(Gui.Member(frm, "miCpGWeb"), MenuItem).PerformClick()
+                    Gui.Click(frm, "miCpGWeb")
                     Assert.StartsWith("The web page and image files are in the 'CpG Results'", Gui.Messages.Last())
                 End Sub)
         Dim strResults As String = Path.Combine(strDir, "CpG_Results")
