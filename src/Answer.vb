@@ -163,7 +163,8 @@ Public Class Answer
     End Sub
 
     Private Sub txtAnswer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtAnswer.TextChanged
-        blnchange = True
+        ' The constructors set the text before strHomo, so only later changes count as edits.
+        blnchange = strHomo IsNot Nothing
     End Sub
 
     ''' <summary>

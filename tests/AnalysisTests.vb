@@ -111,8 +111,16 @@ Public Class AnalysisTests
                                        If TypeOf dlg Is Global.CpG.TracePicture Then
                                            strTitle = dlg.Text
                                            dlg.Close()
-                                       ElseIf TypeOf dlg Is Global.CpG.Answer OrElse TypeOf dlg Is Global.CpG.SNPImage Then
-                                           Gui.Files.Enqueue(If(TypeOf dlg Is Global.CpG.Answer, strText, strImage))
+                                       ElseIf TypeOf dlg Is Global.CpG.SNPImage Then
+                                           Gui.Files.Enqueue(strImage)
+                                           Gui.Click(dlg, "btnSave")
+                                           dlg.Close()
+                                       ElseIf TypeOf dlg Is Global.CpG.Answer Then
+                                           Gui.Files.Enqueue(strText)
+                                           Gui.Click(dlg, "btnSave")
+                                           ' An edited alignment asks whether to save the edits; Yes saves them.
+                                           CType(Gui.Member(dlg, "txtAnswer"), TextBoxBase).Text = "edited"
+                                           Gui.Files.Enqueue(strText & ".edited")
                                            Gui.Click(dlg, "btnSave")
                                            dlg.Close()
                                        Else
@@ -123,7 +131,9 @@ Public Class AnalysisTests
                     ClickCell(frm, MouseButtons.Right, 3, 5)
                     ClickCell(frm, MouseButtons.Right, 1, 1)
                     ClickCell(frm, MouseButtons.Right, 0, 3)
+                    Assert.Equal(1, Gui.Messages.Where(Function(m) m.StartsWith("The alignment information was edited")).Count())
                 End Sub)
+        Assert.Equal("edited", File.ReadAllText(strText & ".edited").TrimEnd())
         Dim strSaved As String = File.ReadAllText(strText)
         Assert.Contains("Query     ", strSaved)
         Assert.Contains("*", strSaved)
