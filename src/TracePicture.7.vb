@@ -524,7 +524,7 @@ Partial Public Class TracePicture
         ' Scans 1000 to 1400 give an 800-pixel-wide bitmap.
         BasesInImage = (PX - StartPeak) * 2
 
-        Bk = New Bitmap(BasesInImage, P1.Height, Drawing.Imaging.PixelFormat.Format32bppRgb)
+        Bk = New Bitmap(BasesInImage, P1.Height, Drawing.Imaging.PixelFormat.Format16bppRgb555)
 
         srcRect.X = 0
         srcRect.Y = 0

@@ -122,7 +122,7 @@ Public Class ViewerTests
     Public Sub PrintsAndPreviewsTheTrace()
         Dim strFile As String = Path.Combine(Inputs.Folder(), "a.ab1")
         Inputs.WriteAbi(strFile, Inputs.Channels(Read))
-        Dim strPdfDir As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+        Dim strPdfDir As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim intPdfs As Integer = If(Directory.Exists(strPdfDir), Directory.GetFiles(strPdfDir, "*.pdf").Length, 0)
         Dim intPages As Integer
         View(strFile, Sub(tp)
