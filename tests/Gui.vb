@@ -65,13 +65,14 @@ Public Module Gui
         For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not frm.Visible OrElse Not frm.Modal OrElse colAnswered.Contains(frm) Then Continue For
             colAnswered.Add(frm)
+            ' Mono shows its common dialogs in a DialogForm that names the dialog as its owner.
+            Dim dlg As Object = If(frm.GetType().Name = "DialogForm", Field(frm, "owner"), Nothing)
             If frm.GetType().Name = "MessageBoxForm" Then
-                Messages.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
-                Dim btns As MessageBoxButtons = frm.GetType().GetField("msgbox_buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)
+                Messages.Add(CStr(Field(frm, "msgbox_text")))
+                Dim btns As MessageBoxButtons = Field(frm, "msgbox_buttons")
                 Dim reply As MsgBoxResult = If(Replies.Count > 0, Replies.Dequeue(), If(btns = MessageBoxButtons.OK OrElse btns = MessageBoxButtons.OKCancel, MsgBoxResult.Ok, MsgBoxResult.Yes))
                 frm.DialogResult = CType(reply, DialogResult)
-            ElseIf frm.GetType().Name = "DialogForm" AndAlso (TypeOf Field(frm, "owner") Is FileDialog OrElse TypeOf Field(frm, "owner") Is FolderBrowserDialog) Then
-                Dim dlg As Object = Field(frm, "owner")
+            ElseIf TypeOf dlg Is FileDialog OrElse TypeOf dlg Is FolderBrowserDialog Then
                 Dim strFile As String = If(Files.Count > 0, Files.Dequeue(), Nothing)
                 If strFile Is Nothing Then
                     frm.DialogResult = DialogResult.Cancel
