@@ -505,9 +505,10 @@ Partial Public Class TracePicture
 
 #Region "Form events"
     Private Sub TracePicture_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Unless Close_Me has been set True, closing only hides the form and cancels the close, so
-        ' the same instance can be shown again.
-        If blnClose_Me = False Then
+        ' Unless Close_Me has been set True, closing a modeless viewer only hides the form and cancels
+        ' the close, so the same instance can be shown again. A viewer shown with ShowDialog is only
+        ' hidden by its close, and must close for the windows it disabled to be enabled again.
+        If blnClose_Me = False And Not Me.Modal Then
             Me.Visible = False
             e.Cancel = True
         End If
@@ -516,6 +517,9 @@ Partial Public Class TracePicture
     Private Sub Picture_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         pd = New System.Drawing.Printing.PrintDocument
 
+        ' The font scaling applied just before Load widens the form that the constructor sized to
+        ' the working area, so it is fitted to the working area again.
+        Me.Bounds = Screen.GetWorkingArea(Me)
         AddHandler pd.PrintPage, AddressOf pb_Print
         Me.Preview.Document = pd
 

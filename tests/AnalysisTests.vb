@@ -131,6 +131,7 @@ Public Class AnalysisTests
                     ClickCell(frm, MouseButtons.Right, 3, 5)
                     ClickCell(frm, MouseButtons.Right, 1, 1)
                     ClickCell(frm, MouseButtons.Right, 0, 3)
+                    Assert.True(frm.Enabled)
                     Assert.Equal(1, Gui.Messages.Where(Function(m) m.StartsWith("The alignment information was edited")).Count())
                 End Sub)
         Assert.Equal("edited", File.ReadAllText(strText & ".edited").TrimEnd())

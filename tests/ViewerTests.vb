@@ -50,6 +50,24 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub FitsTheScreenAndClosingGivesTheMainWindowBack()
+        Dim strDir As String = Inputs.Folder()
+        Inputs.WriteScf(Path.Combine(strDir, "c.scf"), Inputs.Channels(Read))
+        Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Read))
+        Dim colViewers As New List(Of Form)
+        For Each strName As String In {"c.scf", "a.ab1"}
+            View(Path.Combine(strDir, strName), Sub(tp)
+                                                    colViewers.Add(tp)
+                                                    Assert.True(Screen.GetWorkingArea(tp).Contains(tp.Bounds), tp.Bounds.ToString())
+                                                    Gui.Click(tp, "miClose")
+                                                End Sub)
+            Gui.Run(Sub() Assert.True(Gui.MainWindow().Enabled))
+        Next
+        Assert.Same(colViewers(0), colViewers(1))
+        Assert.Equal("ABI trace of a.ab1", colViewers(1).Text)
+    End Sub
+
+    <Fact>
     Public Sub SavesTheSequenceAnScfFileAndAPanel()
         Dim strDir As String = Inputs.Folder()
         Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Read))
