@@ -181,7 +181,7 @@ Partial Public Class CpG
 #Region "Private Methods"
     ''' <summary>
     ''' Saves the square grid with an 880-pixel row label margin and a 400-pixel column label strip.
-    ''' Failures while drawing or saving are ignored.
+    ''' A failure while drawing or saving is reported in a message box.
     ''' </summary>
     Private Sub Draw_Image_Labels(ByVal strfile As String)
         '-------------------------------------Purpose------------------------------------------
@@ -312,13 +312,13 @@ Partial Public Class CpG
             ' Saves the bitmap as the filename.
             btm.Save(strfile)
         Catch exp As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 
 
     ''' <summary>
-    ''' Saves the square grid without labels; failures are ignored.
+    ''' Saves the square grid without labels; a failure is reported in a message box.
     ''' </summary>
     Private Sub Draw_Image(ByVal strfile As String)
         '-------------------------------------Purpose------------------------------------------
@@ -411,12 +411,12 @@ Partial Public Class CpG
             ' Saves the bitmap as the filename.
             btm.Save(strfile)
         Catch exp As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 
     ''' <summary>
-    ''' Saves the lollipop grid with row and column labels; failures are ignored.
+    ''' Saves the lollipop grid with row and column labels; a failure is reported in a message box.
     ''' </summary>
     Private Sub Draw_Image_Lolli_Labels(ByVal strfile As String)
         '-------------------------------------Purpose------------------------------------------
@@ -563,12 +563,12 @@ Partial Public Class CpG
             ' Saves the bitmap as the filename.
             btm.Save(strfile)
         Catch exp As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 
     ''' <summary>
-    ''' Saves the lollipop grid without labels; failures are ignored.
+    ''' Saves the lollipop grid without labels; a failure is reported in a message box.
     ''' </summary>
     Private Sub Draw_Image_Lolli(ByVal strfile As String)
         '-------------------------------------Purpose------------------------------------------
@@ -687,8 +687,7 @@ Partial Public Class CpG
             ' Saves the bitmap as the filename.
             btm.Save(strfile)
         Catch exp As Exception
-
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 

@@ -8,8 +8,8 @@ Partial Public Class CpG
 
     ''' <summary>
     ''' Writes the chart as SVG, with names in a 196-pixel left margin and rotated site labels in an
-    ''' 80-pixel band below. Any exception, such as a missing key or label, is swallowed and no file
-    ''' is written.
+    ''' 80-pixel band below. Any exception, such as a missing key or label, is reported in a message
+    ''' box and no file is written.
     ''' </summary>
     Private Sub SVGLolli_Labels(ByVal strfile As String)
         Dim x, y, Y1, intCol As Integer
@@ -67,7 +67,7 @@ Partial Public Class CpG
                 iRow = iRow + 1
 
                 ' The baseline at Top+15 keeps the 16-pixel text inside its 20-pixel row.
-                strSVG = strSVG & "<text x='10' y = '" & (r.Top + 15).ToString & "' font-size = '16' fill = 'black' font-family = 'monospace'>" & strLabels(iRow) & "</text>" & vbCrLf
+                strSVG = strSVG & "<text x='10' y = '" & (r.Top + 15).ToString & "' font-size = '16' fill = 'black' font-family = 'monospace'>" & System.Security.SecurityElement.Escape(strLabels(iRow)) & "</text>" & vbCrLf
 
                 ' Column 0 of each array is never drawn.
                 For y1 = 1 To mseq.GetUpperBound(1)
@@ -139,13 +139,13 @@ Partial Public Class CpG
             tmpWriter.Write(strStart & strSVG & strEnd)
             tmpWriter.Close()
         Catch ex As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 
     ''' <summary>
     ''' Draws the same chart without names or site labels, so the size is exactly the grid of cells.
-    ''' Any exception is swallowed and no file is written.
+    ''' Any exception is reported in a message box and no file is written.
     ''' </summary>
     Private Sub SVGLolli(ByVal strfile As String)
         Dim x, y, Y1, intCol As Integer
@@ -242,6 +242,7 @@ Partial Public Class CpG
             tmpWriter.Write(strStart & strSVG & strEnd)
             tmpWriter.Close()
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 End Class

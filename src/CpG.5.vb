@@ -72,6 +72,7 @@ Partial Public Class CpG
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(True)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         Finally
 
         End Try
@@ -173,6 +174,7 @@ NextICount:
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(True)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         Finally
 
         End Try
@@ -236,6 +238,7 @@ NextICount:
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(True)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         Finally
 
         End Try
@@ -352,6 +355,7 @@ NextICount:
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(True)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         Finally
 
         End Try
@@ -423,6 +427,7 @@ NextICount:
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(True)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         Finally
 
         End Try

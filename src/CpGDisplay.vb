@@ -172,13 +172,12 @@ Partial Public Class CpG
             Next
 
 
-            ' Reached only if every step above succeeded. Any exception goes to the empty Catch
-            ' and no file is written.
+            ' Reached only if every step above succeeded. Any exception goes to the Catch, which
+            ' reports it, and no file is written.
             btm.Save(strfile)
 
         Catch ex As Exception
-
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
     ''' <summary>
@@ -304,8 +303,7 @@ Partial Public Class CpG
             btm.Save(strfile)
 
         Catch ex As Exception
-
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 #End Region
@@ -362,7 +360,7 @@ Partial Public Class CpG
                 ' still placed at y = 10 x (h - 1).
                 square.Y = square.Height * i : i += 1
 
-                strSVG = strSVG & "<text x='5' y = '" & (square.Top + 10).ToString & "' font-size = '8' fill = 'black' font-family = 'monospace'>" & strLabels(i) & "</text>" & _
+                strSVG = strSVG & "<text x='5' y = '" & (square.Top + 10).ToString & "' font-size = '8' fill = 'black' font-family = 'monospace'>" & System.Security.SecurityElement.Escape(strLabels(i)) & "</text>" & _
                     vbCrLf
 
                 For k = 1 To strArr.GetUpperBound(1)
@@ -411,7 +409,7 @@ Partial Public Class CpG
             sw.Close()
 
         Catch ex As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
 
     End Sub
@@ -489,7 +487,7 @@ Partial Public Class CpG
             sw.Write(strHead & strSVG & strGrpName)
             sw.Close()
         Catch ex As Exception
-
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
 
     End Sub

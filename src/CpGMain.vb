@@ -45,7 +45,7 @@ Partial Public Class CpG
             "<svg xmlns='http://www.w3.org/2000/svg' width='" & btmWidth.ToString & "px' height='" & btmHeight.ToString & "px'>" & vbNewLine & _
             "<g id='oAll'>" & vbNewLine
             strTail = " </g>" & vbNewLine & "</svg>"
-            ' btm must be set here, or the exception is swallowed below and no file is written.
+            ' btm must be set here, or the exception is reported below and no file is written.
             ' The size is replaced two lines down.
             rect = New Rectangle(0, 0, btm.Width, btm.Height)
 
@@ -64,7 +64,7 @@ Partial Public Class CpG
 
                 ' col has already been incremented, so it equals k and labels are read from index
                 ' 1.
-                strSVG = strSVG & "<text x='10' y = '" & (rect.Top + 15).ToString & "' font-size = '16' fill = 'black' font-family = 'monospace'>" & strLabels(col) & "</text>" & vbNewLine
+                strSVG = strSVG & "<text x='10' y = '" & (rect.Top + 15).ToString & "' font-size = '16' fill = 'black' font-family = 'monospace'>" & System.Security.SecurityElement.Escape(strLabels(col)) & "</text>" & vbNewLine
 
                 For i = 1 To strCpG.GetUpperBound(1)
                     rect.X = intScale(i) + 196
@@ -125,12 +125,13 @@ Partial Public Class CpG
                 End If
             Next
 
-            ' Overwrites any existing file. Any exception in this method is discarded, leaving no
-            ' file and no message.
+            ' Overwrites any existing file. Any exception in this method is reported in a message
+            ' box, and no file is written.
             sw = New StreamWriter(strfile, False)
             sw.Write(strHead & strSVG & strTail)
             sw.Close()
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
     ''' <summary>
@@ -219,6 +220,7 @@ Partial Public Class CpG
             sw.Write(strHead & strSVG & strTail)
             sw.Close()
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 #End Region
@@ -331,12 +333,12 @@ Partial Public Class CpG
                     End If
                 Next
             Next
-            ' Exceptions here are also swallowed, so a failed save produces no file and no
-            ' message.
+            ' Exceptions here are also reported, so a failed save produces no file and a message.
             pptPres.SaveAs(strfile, PowerPoint.PpSaveAsFileType.ppSaveAsPresentation, Office.MsoTriState.msoTriStateMixed)
             pptPres.Close()
             pptPres = pptApp.Presentations.Add(Office.MsoTriState.msoTrue)
         Catch ex As Exception
+            MsgBox("Could not save the image.", MsgBoxStyle.Information, "Error")
         End Try
     End Sub
 #End Region

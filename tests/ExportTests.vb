@@ -101,6 +101,24 @@ Public Class ExportTests
     End Sub
 
     <Fact>
+    Public Sub AFailedExportSaysSo()
+        ' A path below a file cannot be written.
+        Dim strBad As String = Path.Combine(Path.GetTempFileName(), "out")
+        Export(Sub(frm, save)
+                   For Each strLabels As String In {"", "_Labels"}
+                       For Each strSub As String In {"Draw_Image", "Draw_Image_Lolli", "Draw_Image_Scale_Lolli", "SVG", "SVGLolli", "SVGLolli_Scale"}
+                           Gui.Member(frm, strSub & strLabels, strBad)
+                       Next
+                       For intJob As Integer = 0 To 2
+                           Gui.Member(frm, "PPT", strBad, intJob)
+                       Next
+                       Gui.Click(frm, "miLabels")
+                   Next
+                   Assert.Equal(18, Gui.Messages.Where(Function(m) m = "Could not save the image.").Count())
+               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub SavingOverAFileAsksFirst()
         Dim strRef As String = Nothing
         Dim strDir As String = AnalysisTests.MakeRun(strRef)
