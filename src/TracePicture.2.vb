@@ -588,16 +588,18 @@ Partial Public Class TracePicture
             End If
         Catch ex As Exception
             X = 1
+            d = X
         End Try
 
         Try
-            Y = CInt(TextBox1.Text.ToString)
+            Dim intCut As Integer = CInt(TextBox1.Text.ToString)
             ' The upper bound is the P1 height divided by the scale: a 96-pixel box at 2X allows 0
-            ' to 48, and at 1/2X allows 0 to 192.
-            If Y > CInt(Me.P1.Height / d) Or Y < 0 Then
+            ' to 48, and at 1/2X allows 0 to 192. Only a value in range becomes the cut off.
+            If intCut > CInt(Me.P1.Height / d) Or intCut < 0 Then
                 e.Cancel = True
                 MsgBox("Cut off number most be between 0 and " & CInt((Me.P1.Height / d)).ToString, MsgBoxStyle.Information, "")
             Else
+                Y = intCut
                 Me.btnReRead.Enabled = True
             End If
         Catch ex As Exception

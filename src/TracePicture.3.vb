@@ -68,7 +68,7 @@ Partial Public Class TracePicture
                 Exit Sub
             End If
             'Saves the bitmap only contains last base calling if drawed
-            pbImage.Image.Save(strFile)
+            pbImage.Image.Save(strFile, Imaging.ImageFormat.Bmp)
         Else
             ' A click on the right half of a picture pages forward, and a click on the left half
             ' pages back.
@@ -229,19 +229,20 @@ Partial Public Class TracePicture
             AddHandler pd.PrintPage, AddressOf pb_Print
             'define page margins (in hundredths of an inch)
             psObj.Margins = New System.Drawing.Printing.Margins(50, 50, 50, 50)
-            ' psObj must already exist, or the exception is swallowed silently by the Catch below.
+            ' psObj must already exist, or the Catch below reports the exception.
             pd.DefaultPageSettings = psObj
             PrintDialog.Document = pd
             If PrintDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
                 ' Print calls pb_Print for every page before returning, so the reset in Finally
                 ' comes after the whole job.
                 pd.Print()
-            Else
+            ElseIf System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count = 0 Then
                 miPrint.Enabled = False
                 miPrintP.Enabled = False
                 miPageOri.Enabled = False
             End If
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Print error")
         Finally
             ' The paging state used by pb_Print must start at zero for the next print or preview.
             intStartp = 0

@@ -10,7 +10,7 @@ Partial Public Class TracePicture
 
     ''' <summary>
     ''' Returns -1 when the file cannot be read. Returns 0 when the user declines raw data or a
-    ''' block lies outside the file. Otherwise returns 1, including after falling back to raw data.
+    ''' block lies outside the file. Otherwise returns 1, or the raw reader's result after falling back to raw data.
     ''' </summary>
     Private Function ABIOpen(ByVal strfile As String, ByVal blnDraw As Boolean) As Integer
         'If blnDraw is True it reads the data an tries to display it
@@ -104,8 +104,7 @@ Partial Public Class TracePicture
                             ' Reaching tag 8 means the scan passed the processed tags without the
                             ' early exit, so the processed set is treated as incomplete. The user
                             ' is asked only when blnDraw is False; when drawing, the raw data
-                            ' opens without asking. The raw reader's result is ignored and 1 is
-                            ' returned.
+                            ' opens without asking. The raw reader's result is returned.
                             If Not blnDraw Then
                                 Dim t As MsgBoxResult = MsgBox("This file appears to contain no processed data." & vbCrLf & _
                                     "Do you want to view the raw data?", MsgBoxStyle.YesNo, "Unprocessed file")
@@ -116,8 +115,7 @@ Partial Public Class TracePicture
                             End If
 
                             'call  a function that reads the raw data
-                            Call ABIRawOpen(strfile, blnDraw)
-                            Return 1
+                            Return ABIRawOpen(strfile, blnDraw)
                         End If
                 End Select
             End With
@@ -141,8 +139,7 @@ Partial Public Class TracePicture
                 End If
 
                 'call  a function that reads the raw data
-                Call ABIRawOpen(strfile, blnDraw)
-                Return 1
+                Return ABIRawOpen(strfile, blnDraw)
             End If
         Next i
 

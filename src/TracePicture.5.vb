@@ -72,7 +72,7 @@ Inherits System.Windows.Forms.Form
 
             Dim file1 As FileStream
 
-            file1 = New FileStream(strfile, FileMode.Open)
+            file1 = New FileStream(strfile, FileMode.Open, FileAccess.Read)
 
             ' The array has one element more than the file, so a zero byte follows the file
             ' data.
@@ -265,7 +265,7 @@ Inherits System.Windows.Forms.Form
         Try
 
 
-            file1 = New FileStream(strfile, FileMode.Open)
+            file1 = New FileStream(strfile, FileMode.Open, FileAccess.Read)
 
             ReDim bData(CInt(file1.Length))
 
@@ -290,7 +290,7 @@ Inherits System.Windows.Forms.Form
 
         j = 0
 
-        For intPt = 0 To bData.GetUpperBound(0) Step 20
+        For intPt = 0 To bData.GetUpperBound(0) - 20 Step 20
 
             ' Records are 20 bytes long. Reading stops at the first record whose bytes 2 to 10
             ' hold "BAR CODE" and a zero byte. Columns after it stay zero because the array
@@ -366,10 +366,10 @@ Inherits System.Windows.Forms.Form
             ' Blends the minima of this block and the next by position j. The weights add up
             ' to 101/100, so with minima 200 and 300 at j = 50 the baseline is 300 * 0.50 +
             ' 200 * 0.51 = 252.
-            sub_min3 = CInt(smin3(wSize + 1) * (j / 100) + smin3(wSize) * ((101 - j) / 100))
-            sub_min2 = CInt(smin2(wSize + 1) * (j / 100) + smin2(wSize) * ((101 - j) / 100))
-            sub_min = CInt(smin(wSize + 1) * (j / 100) + smin(wSize) * ((101 - j) / 100))
-            sub_min_1 = CInt(smin_1(wSize + 1) * (j / 100) + smin_1(wSize) * ((101 - j) / 100))
+            sub_min3 = CInt(smin3(Math.Min(wSize + 1, smin3.GetUpperBound(0))) * (j / 100) + smin3(wSize) * ((101 - j) / 100))
+            sub_min2 = CInt(smin2(Math.Min(wSize + 1, smin2.GetUpperBound(0))) * (j / 100) + smin2(wSize) * ((101 - j) / 100))
+            sub_min = CInt(smin(Math.Min(wSize + 1, smin.GetUpperBound(0))) * (j / 100) + smin(wSize) * ((101 - j) / 100))
+            sub_min_1 = CInt(smin_1(Math.Min(wSize + 1, smin_1.GetUpperBound(0))) * (j / 100) + smin_1(wSize) * ((101 - j) / 100))
 
             ImageArray(0, intPt) = ImageArray(0, intPt) - CInt(sub_min) + 1
             ImageArray(1, intPt) = ImageArray(1, intPt) - CInt(sub_min_1) + 1
@@ -421,7 +421,7 @@ Inherits System.Windows.Forms.Form
         Try
 
 
-            file1 = New FileStream(strfile, FileMode.Open)
+            file1 = New FileStream(strfile, FileMode.Open, FileAccess.Read)
 
             ReDim bData(CInt(file1.Length))
 
@@ -444,7 +444,7 @@ Inherits System.Windows.Forms.Form
 
         j = 0
 
-        For intPt = 0 To bData.GetUpperBound(0) Step 20
+        For intPt = 0 To bData.GetUpperBound(0) - 20 Step 20
 
             If (bData(intPt + 2) = CByte(Asc("B"))) And _
                 (bData(intPt + 3) = CByte(Asc("A"))) And _
@@ -521,15 +521,17 @@ Inherits System.Windows.Forms.Form
             End If
 
         Next
+        ' A last block that no sample reached takes the minima of the block before it.
+        If j = 0 And wSize > 0 Then smin(wSize) = smin(wSize - 1) : smin_1(wSize) = smin_1(wSize - 1) : smin2(wSize) = smin2(wSize - 1) : smin3(wSize) = smin3(wSize - 1)
 
         j = 0
         wSize = 0
 
         For intPt = 0 To ImageArray.GetUpperBound(1)
-            sub_min3 = CInt(smin3(wSize + 1) * (j / 100) + smin3(wSize) * ((101 - j) / 100))
-            sub_min2 = CInt(smin2(wSize + 1) * (j / 100) + smin2(wSize) * ((101 - j) / 100))
-            sub_min = CInt(smin(wSize + 1) * (j / 100) + smin(wSize) * ((101 - j) / 100))
-            sub_min_1 = CInt(smin_1(wSize + 1) * (j / 100) + smin_1(wSize) * ((101 - j) / 100))
+            sub_min3 = CInt(smin3(Math.Min(wSize + 1, smin3.GetUpperBound(0))) * (j / 100) + smin3(wSize) * ((101 - j) / 100))
+            sub_min2 = CInt(smin2(Math.Min(wSize + 1, smin2.GetUpperBound(0))) * (j / 100) + smin2(wSize) * ((101 - j) / 100))
+            sub_min = CInt(smin(Math.Min(wSize + 1, smin.GetUpperBound(0))) * (j / 100) + smin(wSize) * ((101 - j) / 100))
+            sub_min_1 = CInt(smin_1(Math.Min(wSize + 1, smin_1.GetUpperBound(0))) * (j / 100) + smin_1(wSize) * ((101 - j) / 100))
 
             ImageArray(0, intPt) = ImageArray(0, intPt) - CInt(sub_min) + 1
             ImageArray(1, intPt) = ImageArray(1, intPt) - CInt(sub_min_1) + 1

@@ -65,7 +65,8 @@ Partial Public Class TracePicture
         Try
             If txtStart.Text.ToString = "" Then txtStart.Text = "0"
             txtImgArray = CInt(txtStart.Text.ToString)
-            If txtImgArray < 0 Or txtImgArray > ImageArray.GetUpperBound(1) Then
+            ' The last sample cannot start a plot, which draws each sample to the next.
+            If txtImgArray < 0 Or txtImgArray >= ImageArray.GetUpperBound(1) Then
                 txtImgArray = 0
                 txtStart.Text = "0"
             End If
@@ -125,8 +126,8 @@ Partial Public Class TracePicture
         CurrentX = 0
 
         ' Moves to the first called base at or after the start sample. With a start of 0, iCounts
-        ' stays 0.
-        If i > 0 Then
+        ' stays 0 and Peak is the first call.
+        If i >= 0 Then
             For iCounts = 0 To colPBase.Count - 1
                 Peak = CType(colPBase.Item(iCounts.ToString()), Point)
                 If Peak.X >= i Then Exit For
@@ -139,7 +140,7 @@ Partial Public Class TracePicture
         Current_Base_Display = iCounts - CInt((iCounts - 5) / 10) * 10
 
         If bRef Then
-            If i > 0 Then
+            If i >= 0 Then
                 For iRefCount = 0 To colRef.Count - 1
                     Peak2 = CType(colRef.Item(iRefCount.ToString()), Point)
                     If Peak2.X >= i Then Exit For
@@ -269,9 +270,9 @@ Partial Public Class TracePicture
         GetNext.Y = 1000
         For count = LopStart To LopStart + 1000
             'find the lowest
-            If ImageArray(LopIndex, LopStart) < GetNext.Y Then
-                GetNext.Y = ImageArray(0, LopStart)
-                GetNext.X = LopStart - count
+            If ImageArray(LopIndex, count) < GetNext.Y Then
+                GetNext.Y = ImageArray(LopIndex, count)
+                GetNext.X = count - LopStart
             End If
 
         Next count
@@ -393,17 +394,17 @@ Partial Public Class TracePicture
         intLastGoodBase = 0
 
         ' A candidate starts where row 4 turns from 0 to nonzero. It must lie more than intStep
-        ' after the last one and be taller than Y on its row-5 channel.
+        ' after the last one and be taller than Y on the channel of its letter.
         For intCurrentScan = 0 To ImageArray.GetUpperBound(1) - 100
             If (ImageArray(4, intCurrentScan + 1) <> 0) And ImageArray(4, intCurrentScan) = 0 Then
-                If (intCurrentScan - intLastGoodBase) > intStep And ImageArray(ImageArray(5, intCurrentScan), intCurrentScan) > Y Then
+                If (intCurrentScan - intLastGoodBase) > intStep And ImageArray("TGCA".IndexOf(Chr(ImageArray(4, intCurrentScan + 1))), intCurrentScan) > Y Then
                     intCurrentPeak = ImageArray(4, intCurrentScan + 1)
                     intLastGoodBase = intCurrentScan
                     CurrentPoint.X = intCurrentScan
                     CurrentPoint.Y = ImageArray(4, intCurrentScan + 1)
                     colCurves.Add(CurrentPoint, colCurves.Count.ToString)
                 Else
-                    If Not (((intCurrentScan - intLastGoodBase) > intStep) And (intCurrentPeak = ImageArray(5, intCurrentScan + 1))) Then
+                    If Not (((intCurrentScan - intLastGoodBase) > intStep) And (intCurrentPeak = ImageArray(4, intCurrentScan + 1))) Then
                         intCurrentPeak = ImageArray(4, intCurrentScan + 1)
                         intLastGoodBase = intCurrentScan
                         CurrentPoint.X = intCurrentScan
@@ -695,9 +696,9 @@ Partial Public Class TracePicture
             Gtr = Lesser
             For Lesser = 0 To Lesser
                 TempLesser(Lesser) = ImageArray(0, Lesser)
-                Tempgtr(Lesser) = ImageArray(0, Lesser)
-                TempA(Lesser) = ImageArray(0, Lesser)
-                TempG(Lesser) = ImageArray(0, Lesser)
+                Tempgtr(Lesser) = ImageArray(2, Lesser)
+                TempA(Lesser) = ImageArray(3, Lesser)
+                TempG(Lesser) = ImageArray(1, Lesser)
 
             Next
             ' After the loop, Lesser is one past the upper bound, so this is the middle index of

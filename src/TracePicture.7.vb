@@ -179,7 +179,7 @@ Partial Public Class TracePicture
                 If MaxPH = 0 Then
                     MaxPH = 1
                 End If
-                LPeak(3).Peak3Ratio = MaxPS / MaxPH
+                LPeak(5).Peak3Ratio = MaxPS / MaxPH
                 If Max3PeakRatio < LPeak(5).Peak3Ratio Then
                     Max3PeakRatio = LPeak(5).Peak3Ratio
                 End If
@@ -223,8 +223,8 @@ Partial Public Class TracePicture
         m2 = 9
         ' In this moving average, m1 steps from 0 down to -8 over the first nine calls and m2 from
         ' 9 down to 0 over the last nine, so j never leaves N_Peak. In the middle the window runs
-        ' from i - 8 to i + 9. At i = 0 it covers scores 0 to 9, and the sum is divided by m2 - m1
-        ' = 9.
+        ' from i - 8 to i + 9. At i = 0 it covers scores 0 to 9, and the sum is divided by their
+        ' count, m2 - m1 + 1 = 10.
         For i = 0 To N_Peak.GetUpperBound(0)
             bp = colProb(i.ToString)
             If i < 9 Then
@@ -236,7 +236,7 @@ Partial Public Class TracePicture
             For j = i + m1 To i + m2
                 v1 += N_Peak(j)
             Next
-            v1 = v1 / (m2 - m1)
+            v1 = v1 / (m2 - m1 + 1)
             bp.Smooth_Score = v1
             v1 = 0
         Next
@@ -340,7 +340,7 @@ Partial Public Class TracePicture
         intPage = 0
 
         Dim i As Integer = 0
-        If xpoint > 0 Then
+        If xpoint >= 0 Then
             For i = 0 To colPBase.Count - 1
                 p = CType(colPBase(i.ToString), Point)
                 If p.X >= xpoint Then Exit For
@@ -536,7 +536,7 @@ Partial Public Class TracePicture
         fT = Bk.Height / BitMapY
         BitMapY = Bk.Height
         Im = StartPeak  'start with the picture
-        If Im > 0 Then
+        If Im >= 0 Then
             For Pn1 = 0 To colPBase.Count - 1
                 pR = CType(colPBase(Pn1.ToString), Point)
                 If pR.X >= Im Then Exit For
@@ -544,7 +544,7 @@ Partial Public Class TracePicture
         End If
 
         If bRef Then
-            If Im > 0 Then
+            If Im >= 0 Then
                 For RefNum = 0 To colRef.Count - 1
                     Points = CType(colRef(RefNum.ToString), Point)
                     If Points.X >= Im Then Exit For
@@ -601,6 +601,7 @@ Partial Public Class TracePicture
                         If ImageArray(2, Im + 2) > MaxA Then MaxA = ImageArray(2, Im + 2) : strBasePoint = "C"
                         If ImageArray(3, Im + 2) > MaxA Then MaxA = ImageArray(3, Im + 2) : strBasePoint = "A"
                         strType = strBasePoint
+                        BasePointB = 0
                         If MaxA <> ImageArray(0, Im + 2) Then BasePointB = ImageArray(0, Im + 2) : strBasePoint = "T"
                         If MaxA <> ImageArray(1, Im + 2) And ImageArray(1, Im + 2) > BasePointB Then BasePointB = ImageArray(1, Im + 2) : strBasePoint = "G"
                         If MaxA <> ImageArray(2, Im + 2) And ImageArray(2, Im + 2) > BasePointB Then BasePointB = ImageArray(2, Im + 2) : strBasePoint = "C"

@@ -88,7 +88,7 @@ Partial Public Class TracePicture
         intPic = intStart
         k = 0
         intLoop = 0
-        If intPic > 0 Then
+        If intPic >= 0 Then
             ' colPBase is keyed "0", "1" and so on, with X the scan and Y the character code of
             ' the base. This loop finds the first base at or after the start scan.
             For intScaleCounter = 0 To colPBase.Count - 1
@@ -105,7 +105,7 @@ Partial Public Class TracePicture
         intCounter1 = intScaleCounter - CInt((intScaleCounter - 5) / 10) * 10
 
         If bRef Then
-            If intPic > 0 Then
+            If intPic >= 0 Then
                 ' Leaves intCounter at the first reference base at or after the start scan.
                 For intCounter = 0 To colRef.Count - 1
                     RefPoint = colRef.Item(intCounter.ToString)
@@ -143,7 +143,7 @@ Partial Public Class TracePicture
                                 While (RefPoint.X <= intStart)
                                     g.DrawString(Chr(RefPoint.Y), Fontarial, AutoCScaleSolidBrush, k, 30 + BlastSearch)
                                     intCounter = intCounter + 1
-
+                                    If intCounter >= colRef.Count Then Exit While
 
                                     RefPoint = colRef.Item(intCounter.ToString)
                                     BlastSearch = BlastSearch + 10
@@ -345,7 +345,8 @@ Partial Public Class TracePicture
 
         'find the first complimentary sequence that ends an basic sequence
         products = First_Seq.Length
-        For i As Integer = 0 To first_ints.GetUpperBound(0)
+        ' The last slot of first_ints is the -1 end marker, not a hit.
+        For i As Integer = 0 To first_ints.GetUpperBound(0) - 1
             For j As Integer = 0 To second_ints.GetUpperBound(0)
                 If ((first_ints(i) + products + 1) = second_ints(j)) Then
                     mas(0) = first_ints(i)
@@ -365,11 +366,11 @@ Partial Public Class TracePicture
     ''' earliest offset. Seq must be at least as long as LostSeq.
     ''' </summary>
     Private Function FindSeq(ByVal LostSeq As String, ByVal Seq As String) As Integer
-        Dim LostSeqFound(Seq.Length - LostSeq.Length - 1) As Integer
+        Dim LostSeqFound(Seq.Length - LostSeq.Length) As Integer
         Dim maxscore As Integer
         Dim maxscore_pos As Integer
 
-        For i As Integer = 0 To LostSeqFound.GetUpperBound(0) - 1
+        For i As Integer = 0 To LostSeqFound.GetUpperBound(0)
             For letter As Integer = 0 To LostSeq.Length - 1
 
                 If Seq.Substring(i + letter, 1) = LostSeq.Substring(letter, 1) Then

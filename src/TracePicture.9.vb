@@ -39,6 +39,7 @@ Partial Public Class TracePicture
             strStartSeq = OpenTXT(strfile)
             If strStartSeq = "" Then Throw New Exception("No sequence found")
             strRef(0) = strStartSeq
+            strStartSeq = ""
             strFileNames(0) = "Ref        "
         Catch ex As Exception
             ' A cancelled dialog shows no message, but the caller still gets an exception.
@@ -298,6 +299,10 @@ Partial Public Class TracePicture
             ' A blank or non-numeric stop box means the last sample column.
             perm = ImageArray.GetUpperBound(1)
         End Try
+        ' As in DrawPlot, boxes outside the trace fall back to its ends and a reversed range is swapped.
+        If start < 0 Or start > ImageArray.GetUpperBound(1) Then start = 0
+        If perm < 1 Or perm > ImageArray.GetUpperBound(1) Then perm = ImageArray.GetUpperBound(1)
+        If start > perm Then i = start : start = perm : perm = i
         ' Samples from start through perm inclusive are saved, so there are cliplen + 1 of them.
         cliplen = perm - start
 
@@ -636,6 +641,7 @@ Partial Public Class TracePicture
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Error")
 
         Finally
             Try
@@ -729,6 +735,7 @@ Partial Public Class TracePicture
             End If
 
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Error")
 
         Finally
             Try

@@ -118,6 +118,14 @@ Public Module Gui
         Return frm
     End Function
 
+    ''' <summary>Lets the answering timer tick, so that a dialog shown again straight after is answered again.</summary>
+    Public Sub Tick()
+        Dim dtEnd As Date = Now.AddMilliseconds(200)
+        While Now < dtEnd
+            Application.DoEvents()
+        End While
+    End Sub
+
     ''' <summary>Clicks a named menu item or button of a form, as the user would.</summary>
     Public Sub Click(ByVal frm As Form, ByVal strItem As String)
         Dim item As Object = Member(frm, strItem)

@@ -82,6 +82,8 @@ Public Class ViewerTests
                                                 Gui.Click(tp, "miSave")
                                                 Assert.Equal(Gui.Member(tp, "Get_Sequence", False), File.ReadAllText(Path.Combine(strDir, "whole.txt")))
                                                 Gui.Click(tp, "miClip")
+                                                ' A stop past the trace's end saves up to its end.
+                                                CType(Gui.Member(tp, "txtStop"), TextBox).Text = "99999"
                                                 Gui.Files.Enqueue(strSaved)
                                                 Gui.Click(tp, "miSaveSCF")
                                                 Gui.Files.Enqueue(Path.Combine(strDir, "panel.bmp"))
@@ -123,13 +125,23 @@ Public Class ViewerTests
                           Gui.Click(tp, "miStats")
                           Assert.StartsWith("A: average peak height = ", Gui.Messages.Last())
                           Assert.StartsWith(Gui.Member(tp, "Get_Sequence", True), Read & Read)
-                          ' Every peak of this trace lies under a cut off of 300.
+                          ' At 10X the box takes no more than a tenth of the panel height, so 300 is refused and the cut off stays.
+                          Dim intCut As Integer = Gui.Member(tp, "Cut_Off")
                           CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "300"
+                          Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
+                          Assert.StartsWith("Cut off number most be between 0 and ", Gui.Messages.Last())
+                          Assert.Equal(intCut, Gui.Member(tp, "Cut_Off"))
+                          ' At 1/2X it is taken, and every peak of this trace lies under it.
+                          CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 7
                           Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
                           Gui.Click(tp, "btnReRead")
                           Assert.Equal("", Gui.Member(tp, "Get_Sequence", True))
                           Gui.Click(tp, "miVisualStats")
                           Gui.Click(tp, "miNone")
+                          ' The last sample cannot start the plot: the start goes back to 0.
+                          CType(Gui.Member(tp, "txtStart"), TextBox).Text = (CType(Gui.Member(tp, "ImageArray"), Integer(,)).GetUpperBound(1)).ToString()
+                          Gui.Click(tp, "btnRedraw")
+                          Assert.Equal("0", CType(Gui.Member(tp, "txtStart"), TextBox).Text)
                           CType(Gui.Member(tp, "cboScale"), ComboBox).SelectedIndex = 0
                           CType(Gui.Member(tp, "TextBox1"), TextBox).Text = "20"
                           Gui.Member(tp, "TextBox1_Validating", Nothing, New ComponentModel.CancelEventArgs())
@@ -163,6 +175,14 @@ Public Class ViewerTests
                           Gui.Click(tp, "miPrintP")
                           Gui.Click(tp, "miPrint")
                           Assert.Empty(Gui.Messages.Where(Function(m) m.Contains("printer")))
+                          ' A cancelled print dialog leaves printing open.
+                          Gui.OnDialog = Function(dlg As Form)
+                                             dlg.DialogResult = DialogResult.Cancel
+                                             Return True
+                                         End Function
+                          Gui.Tick()
+                          Gui.Click(tp, "miPrint")
+                          Assert.True(CType(Gui.Member(tp, "miPrint"), MenuItem).Enabled)
                       End Sub)
         Assert.True(intPages >= 1)
         ' The PDF printer writes its file once the job has passed through CUPS.
