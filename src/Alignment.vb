@@ -247,6 +247,7 @@ Public Class Alignment
                                 End If
                             End If
                             iRCount = iRCount + 1
+                            If iRCount > colRef.Count - 1 Then Exit Do
                             Dim oNextTemp As Object = colRef.Item(iRCount.ToString)
                             If oNextTemp Is Nothing Then
                                 pe = ppPos
@@ -282,6 +283,7 @@ Public Class Alignment
         Next
         ' The cutoff line uses the same scale as the curves.
         graph.DrawLine(Pens.Red, 0, iMax - (sngRatio * iCutOFF), bitDraw.Width, iMax - (sngRatio * iCutOFF))
+        For Each obj As IDisposable In New IDisposable() {graph, p, p2, p3, p4, p5, p6, p7, p8, f, ForeBlack, ForeRed, colorw} : obj.Dispose() : Next
 
         Return bitDraw
 fh:
@@ -321,8 +323,6 @@ fh:
                 ' leads the site in the called trace. It is the side after the site here because
                 ' the string is reverse complemented.
                 p = 10 - sRef.Substring(iCG + 2, 10).Replace(" ", "").Length
-                ' If the string is not found, IndexOf gives -1 and the jIndex lookups below raise
-                ' an exception, shown by the message box.
                 j = sTemp.ToUpper.IndexOf(sSearchString.ToUpper) - p
             Else
                 sSearchString = sSearchString.Replace(" ", "")
@@ -331,6 +331,9 @@ fh:
                 p = 10 - sRef.Substring(iCG - 10, 10).Replace(" ", "").Length
                 j = sTemp.ToUpper.IndexOf(sSearchString.ToUpper) - p
             End If
+            ' A window that is not among the called bases has no place in the trace; the message box
+            ' reports it.
+            If sTemp.ToUpper.IndexOf(sSearchString.ToUpper) < 0 Then Throw New Exception("The sequence was not found in the trace file.")
 
             ' The window is 120 trace points either side of the second site base, clamped to the
             ' first and last called positions.

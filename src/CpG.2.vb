@@ -538,6 +538,7 @@ Partial Public Class CpG
         For k = 0 To colCpG.Count
             graph.DrawLine(Pens.Black, 0.0F, CSng(intHeight * k), CSng(recBK.Width), CSng(intHeight * k))
         Next
+        For Each obj As IDisposable In New IDisposable() {graph, brshCpG, brshM, brshU, brshNN, brshTG, brshCA, brshBK} : obj.Dispose() : Next
         pCpG.Image = btm
         sCount = "Out of " & iCount(0).ToString & " CpG dinucleotides there are " & iCount(1).ToString & _
                  " methylated and " & iCount(2).ToString & " unmethylated CpGs. " & iCount(3).ToString & " were untyped and " & _

@@ -24,7 +24,8 @@ Partial Public Class CpG
         If strSave = "" Or strSave = "Cancel" Then Exit Sub
 
         'Make complimentry strings
-        strComplement = Space(strRef.Length)    'String indicating position
+        ' Two spare spaces let the three-character label test below run at the last two bases.
+        strComplement = Space(strRef.Length + 2)    'String indicating position
         strRow = strComplement  'String indicating row number
         strCpGRef = ""
         strText = ""
@@ -268,6 +269,7 @@ Partial Public Class CpG
         For intCol = 0 To intCpG
             g.DrawLine(Pens.Black, 0.0F, intHeight * intCol, rectCell.Width, intHeight * intCol)
         Next
+        For Each obj As IDisposable In New IDisposable() {g, brGray, brBlack, brWhite, brYellow, brGreen, brPink, brLight} : obj.Dispose() : Next
 
         pCpG.Image = btm
     End Sub
@@ -368,6 +370,8 @@ Partial Public Class CpG
         bStop = True
         bMask = False
         miEdit.Checked = False
+        ' Leaving consensus view gives back the 10 pixels it added.
+        If miCon.Checked = True Then Me.Height = Me.Height - 10
         miCon.Checked = False
         progFiles.Visible = True
         frmMain.miCG.PerformClick()

@@ -63,14 +63,14 @@ Public Class Graph_Node
         Get
             Dim Temp(3) As Integer, TempLength As Integer, TempLength2 As Integer
             If (qNext > qEnd) Then
-                TempLength = qStart - qEnd
+                TempLength = qEnd - qStart
             Else
-                TempLength = qStart - qNext
+                TempLength = qNext - qStart
             End If
             If (rNext > rEnd) Then
-                TempLength2 = rStart - rEnd
+                TempLength2 = rEnd - rStart
             Else
-                TempLength2 = rStart - rNext
+                TempLength2 = rNext - rStart
             End If
             If TempLength2 > TempLength Then
                 Temp(0) = rStart

@@ -105,7 +105,7 @@ Public Class Homology
         cQuery = sQuery.ToCharArray
         If Reverse_Ref Then
             Array.Reverse(cRef)
-            SeqRev()
+            SeqRev(True)
         End If
         ' Either sequence being empty throws, so callers must handle the exception.
         If (lRef = 0) Or (lQuery = 0) Then Throw New Exception("No sequence for one of the inputs.") : Exit Sub
@@ -492,7 +492,7 @@ Public Class Homology
                 Array.Reverse(cRef)
                 SeqRev(True)
                 sRef = New String(cRef)
-                sRefCG = Reverse_Comp(sRefCG)
+                If sRefCG IsNot Nothing Then sRefCG = Reverse_Comp(sRefCG)
             End If
             ' Key 0 is a sentinel at the origin and key 1 one at the far end of both sequences.
             ' Keys equal the collection count before each Add, so they run 0, 1, 2 and serve as

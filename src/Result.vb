@@ -107,8 +107,8 @@ Public Class Result
         Loop Until iPos = iStart
         If strSpacedRef.Substring(iPos, 2) = "CG" Then Return iPos - Start_Point
 
-        ' Needs 20 characters from iPos, or Substring throws.
-        Dim strFind As String = strSpacedRef.Substring(iPos, 20)
+        ' Looks at the 20 characters from iPos, or fewer near the end.
+        Dim strFind As String = strSpacedRef.Substring(iPos, Math.Min(20, strSpacedRef.Length - iPos))
         Dim iPoint As Integer = strFind.IndexOf("CG")
         If iPoint = -1 Then
             iPoint = strFind.IndexOf("C")

@@ -6,7 +6,7 @@ Public Class SNPImage
         With sfRawData
             .Title = Title
             .Filter = Extension
-            .ShowDialog()
+            If .ShowDialog() <> DialogResult.OK Then Return "Cancel"
             If System.IO.File.Exists(.FileName) Then
                 ' Choosing No opens the dialog again through recursion. Cancel returns the literal
                 ' text "Cancel", so callers must test for it as well as for an empty name.

@@ -219,9 +219,9 @@ Partial Public Class TracePicture
                 sWord = strAQuery.Substring(iDex, 2)
                 itmp = sWord.IndexOf(" ")
                 ' A query gap under the C or the G of a reference CG moves one place to the side
-                ' that leaves a CpG call under the site. This needs at least one character after
-                ' the site.
-                If itmp <> -1 And iDex + 2 < strAQuery.Length Then 'A space was found
+                ' that leaves a CpG call under the site. This needs at least one character before
+                ' and after the site.
+                If itmp <> -1 And iDex > 0 And iDex + 2 < strAQuery.Length Then 'A space was found
                     If itmp = 0 Then ' The space is in the C
                         sWord = strAQuery.Substring(iDex - 1, 3).Replace(" ", "")
                         sWord2 = strAQuery.Substring(iDex, 3).Replace(" ", "")
@@ -605,7 +605,8 @@ Partial Public Class TracePicture
                             sRow = sRow & CType(Chr(pBases.Y), String)
                             RefPlace(iLoop) = pBases.X
                         Next
-                        iRefStart = strRef.IndexOf(sRow.Replace(" ", ""))
+                        ' A reverse trace's row is the reverse complement of the reference.
+                        iRefStart = strRef.IndexOf(If(iNewRes.Reverse, DNA_Manip.Reverse_Comp(sRow.Replace(" ", "")), sRow.Replace(" ", "")))
                         strDoc = strDoc & "<tr>"
                         For i = 0 To newCG.GetUpperBound(0)
                             Dim tSTR As String
@@ -653,6 +654,7 @@ Partial Public Class TracePicture
                                     fileNamePNG = IO.Path.Combine(strDir, fileName.Replace(strExtension, "_" + newCG(i) + ".png"))
                                     Dim nBMP As System.Drawing.Bitmap = DrawPlot(iRight, iLeft, adjustCut, iCount2, iNewRes.Reverse)
                                     nBMP.Save(fileNamePNG)
+                                    nBMP.Dispose()
                                     strDoc = strDoc & "<td><IMG SRC=" & _
                                     fileName.Replace(strExtension, "_" + newCG(i) + ".png") & _
                                     " ALIGN = Top><br> The file " & fileName & _

@@ -74,6 +74,7 @@ Partial Public Class TracePicture
             " directory located in the data files directory.", _
                        MsgBoxStyle.Information, "File created")
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Error")
 
         End Try
 
@@ -206,7 +207,7 @@ Partial Public Class TracePicture
         ' Move the base-call cursor to the first call at or after the start sample. Points carry
         ' the trace position in X and a character code in Y, and collection keys are the indexes
         ' as strings.
-        If g_index > 0 Then
+        If g_index >= 0 Then
 
             For bIndex = 0 To colPBase.Count - 1
                 PointB = colPBase.Item(bIndex.ToString)
@@ -216,7 +217,7 @@ Partial Public Class TracePicture
         End If
 
         ' Same for the reference cursor.
-        If g_index > 0 Then
+        If g_index >= 0 Then
 
             For rPoint = 0 To colRef.Count - 1
                 PointR = colRef.Item(rPoint.ToString)
@@ -238,7 +239,7 @@ Partial Public Class TracePicture
             GrfxObj.DrawLine(C_Pen, q_index, high_point - CInt(ImageArray(3, g_index) * ratio), q_index + 2, high_point - CInt(ImageArray(3, g_index + 1) * ratio))
             Try
 
-                If rPoint + 1 < colRef.Count And rPoint > -1 Then
+                If rPoint < colRef.Count And rPoint > -1 Then
                     ' Several reference letters can share one trace position. Each further one is
                     ' drawn 10 pixels lower, starting 30 pixels from the top.
                     If PointR.X = g_index Then
@@ -257,9 +258,9 @@ Partial Public Class TracePicture
                                 End If
                             End If
                             rPoint += 1
-                            ' Once rPoint passes the last key this lookup throws. The Catch
-                            ' absorbs it, and the rPoint + 1 < colRef.Count test then stops
-                            ' further reference letters.
+                            ' Past the last key there is no next letter, and the rPoint <
+                            ' colRef.Count test then stops further reference letters.
+                            If rPoint > colRef.Count - 1 Then Exit Do
                             PointR = colRef.Item(rPoint.ToString)
                             ArrayX += 10
                         Loop Until PointR.X > g_index
@@ -293,6 +294,7 @@ Partial Public Class TracePicture
         Next
         'put a red line
         GrfxObj.DrawLine(Pens.Red, 0, high_point - ratio * Y, bmp.Width, high_point - ratio * Y)
+        For Each obj As IDisposable In New IDisposable() {GrfxObj, G_Pen, A_Pen, T_Pen, C_Pen, G_Pen_d, A_Pen_d, T_Pen_d, C_Pen_d, vFont, vBrush, vBrushRed, vBackground} : obj.Dispose() : Next
         Return bmp
     End Function
 

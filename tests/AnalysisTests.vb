@@ -114,6 +114,10 @@ Public Class AnalysisTests
                                        ElseIf TypeOf dlg Is Global.CpG.SNPImage Then
                                            Gui.Files.Enqueue(strImage)
                                            Gui.Click(dlg, "btnSave")
+                                           ' A cancelled second save neither asks nor writes.
+                                           Gui.Tick()
+                                           Gui.Click(dlg, "btnSave")
+                                           Assert.DoesNotContain("Do you want to overwrite this file?", Gui.Messages)
                                            dlg.Close()
                                        ElseIf TypeOf dlg Is Global.CpG.Answer Then
                                            Gui.Files.Enqueue(strText)
@@ -143,6 +147,27 @@ Public Class AnalysisTests
         End Using
         Assert.Equal("SCF trace of c.scf", strTitle)
     End Sub
+    <Fact>
+    Public Sub InspectingASiteMissingFromTheTraceSaysSo()
+        Dim colCalls As New Collection
+        For i As Integer = 0 To 29
+            colCalls.Add(New Point(20 + 12 * i, Asc("T")), i.ToString)
+        Next
+        Dim ar(5, 399) As Integer
+        Dim al As New Global.CpG.Alignment(ar, New String("T"c, 30), New String("G"c, 10) & "CG" & New String("G"c, 18), colCalls, colCalls, Nothing, False, 20)
+        Dim bShown As Boolean
+        Gui.Run(Sub()
+                    Gui.OnDialog = Function(dlg As Form)
+                                       bShown = True
+                                       dlg.Close()
+                                       Return True
+                                   End Function
+                    al.CreateView(10)
+                    Assert.Equal("The sequence was not found in the trace file.", Gui.Messages.Last())
+                End Sub)
+        Assert.False(bShown)
+    End Sub
+
     ''' <summary>Answers the next Input_Form with each value in turn, until one is accepted.</summary>
     Private Shared Sub Enter(ByVal frm As Form, ByVal strMenu As String, ParamArray strValues() As String)
         Gui.OnDialog = Function(dlg As Form)

@@ -7,6 +7,9 @@ Public Class WebTests
         Dim strDir As String = Inputs.RunFolder(strRef)
         Inputs.WriteAbi(Path.Combine(strDir, "a.ab1"), Inputs.Channels(Inputs.Bisulphite(AnalysisTests.Patterns(0))))
         Inputs.WriteScf(Path.Combine(strDir, "c.scf"), Inputs.Channels(Inputs.Reverse(Inputs.Bisulphite(AnalysisTests.Patterns(2)))))
+        ' Reads of bases 40 to 174 only, one each way.
+        Inputs.WriteAbi(Path.Combine(strDir, "pf.ab1"), Inputs.Channels(Inputs.Bisulphite(AnalysisTests.Patterns(2)).Substring(40, 135)))
+        Inputs.WriteScf(Path.Combine(strDir, "pr.scf"), Inputs.Channels(Inputs.Reverse(Inputs.Bisulphite(AnalysisTests.Patterns(2)).Substring(40, 135))))
         Gui.Run(Sub()
                     Dim frm As Form = Gui.MainWindow()
                     AnalysisTests.AnswerFiles(strRef, strDir)
@@ -16,7 +19,7 @@ Public Class WebTests
         Dim strResults As String = Path.Combine(strDir, "CpG_Results")
         Dim strPage As String = File.ReadAllText(Path.Combine(strResults, "CG_Results.htm"))
         Dim rows As String() = strPage.Split({"<tr>"}, StringSplitOptions.None).Skip(2).ToArray()
-        Assert.Equal(2, rows.Length)
+        Assert.Equal(4, rows.Length)
         For Each strName As String In {"a.ab1", "c.scf"}
             Dim strRow As String = rows.Single(Function(r) r.Contains("The file " & strName))
             Dim imgs As String() = Regex.Matches(strRow, "IMG SRC=(\S+)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
@@ -25,6 +28,9 @@ Public Class WebTests
                 Assert.True(File.Exists(Path.Combine(strResults, strImg)), strImg)
             Next
         Next
-        Assert.Equal(2 * Inputs.Sites.Length, Directory.GetFiles(strResults, "*.png").Length)
+        ' A partial read has images of the same sites either way.
+        Dim Images = Function(strName As String) Regex.Matches(rows.Single(Function(r) r.Contains("The file " & strName)), "IMG SRC=\S+_(\w+)\.png").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray()
+        Assert.NotEmpty(Images("pf.ab1"))
+        Assert.Equal(Images("pf.ab1"), Images("pr.scf"))
     End Sub
 End Class
