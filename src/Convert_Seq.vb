@@ -55,9 +55,8 @@ Public Class Convert_Seq
             Seq = S.ToUpper
 
         Catch e As Exception
-            ' The original error is replaced. btnSelect_Click swallows it, so bF stays False and
-            ' Create stays disabled.
-            Throw New Exception
+            ' The error goes on to btnSelect_Click, which reports it and disables Create.
+            Throw
         End Try
         Return Seq
     End Function
@@ -124,7 +123,9 @@ Public Class Convert_Seq
 
         Catch ex As Exception
             'file could not open, data file could not be read
-
+            bF = False
+            OK_Button.Enabled = False
+            MsgBox("Could not read the sequence file." & ControlChars.CrLf & ex.Message, MsgBoxStyle.Information, "File error")
         End Try
     End Sub
 

@@ -121,6 +121,7 @@ Partial Public Class CpG_Primer
                 k += 1 : l += 1
             Next
             h.DrawLines(pRed, pt)
+            For Each obj As IDisposable In New IDisposable() {g, h, i1, f, bl, rd, p, pBlack, pRed} : obj.Dispose() : Next
             pDraw.Image = Nothing : pDraw.Image = btmTm
             chRev.Enabled = True
             btnSave.Enabled = True
@@ -225,8 +226,10 @@ Partial Public Class CpG_Primer
         NewString = NewString.Replace("b", "V")
         NewString = NewString.Replace("w", "W")
         NewString = NewString.Replace("d", "H")
+        NewString = NewString.Replace("h", "D")
         NewString = NewString.Replace("a", "T")
         NewString = NewString.Replace("k", "M")
+        NewString = NewString.Replace("m", "K")
         NewString = NewString.Replace("r", "Y")
         NewString = NewString.Replace("v", "B")
         NewString = NewString.Replace("y", "R")
@@ -248,6 +251,8 @@ Partial Public Class CpG_Primer
         Dim sw As StreamWriter
         Dim intTm As Single
         Dim strTmp As String
+        ' As in NewPrimer, a primer that would run past the end of the sequence is not saved.
+        If intStart + CInt(txtLength.Text) > strRef.Length Then Exit Sub
 
         'Ask for Text file name.
         strTxtFilename = FileAccessClass.FileStringAppend(FileAccessClass.FileJob.SaveAs, "Append primer to text file.", "Append to text file (*.txt)|*.txt")

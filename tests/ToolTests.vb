@@ -25,6 +25,10 @@ Public Class ToolTests
                                            Gui.Files.Enqueue(strPrimers)
                                            Gui.Click(dlg, "btnSave")
                                            Gui.Click(dlg, "btnTest")
+                                           ' A primer that would run past the end is not saved.
+                                           Gui.Member(dlg, "p_MouseUp", Nothing, New MouseEventArgs(MouseButtons.Left, 1, 9 + 210 * 9, 5, 0))
+                                           Gui.Files.Enqueue(strPrimers)
+                                           Gui.Click(dlg, "btnSave")
                                            dlg.Close()
                                        ElseIf TypeOf dlg Is Global.CpG.Answer Then
                                            strReport = CType(Gui.Member(dlg, "txtAnswer"), TextBoxBase).Text
@@ -48,6 +52,8 @@ Public Class ToolTests
         Dim strTop As String = Inputs.Folder()
         Dim strRef As String = Path.Combine(strTop, "ref.txt")
         Inputs.WriteText(strRef, "acgcc" & vbCrLf & "GCGG")
+        Dim strEmpty As String = Path.Combine(strTop, "empty.txt")
+        File.WriteAllText(strEmpty, "")
         Dim strOptions As String() = {"rboC_To_T_and_CG", "rboC_To_T_but_No_CG", "rboG_To_A_and_CG", "rboG_To_A_but_Not_CG"}
         Gui.Run(Sub()
                     Dim frm As Form = Gui.MainWindow()
@@ -60,6 +66,11 @@ Public Class ToolTests
                                            Gui.Files.Enqueue(Path.Combine(strTop, strOption & ".txt"))
                                            Gui.Click(dlg, "OK_Button")
                                        Next
+                                       ' An empty file is refused and Create is disabled.
+                                       Gui.Files.Enqueue(strEmpty)
+                                       Gui.Click(dlg, "btnSelect")
+                                       Assert.StartsWith("Could not read the sequence file.", Gui.Messages.Last())
+                                       Assert.False(CType(Gui.Member(dlg, "OK_Button"), Button).Enabled)
                                        Gui.Click(dlg, "Cancel_Button")
                                        Return True
                                    End Function
