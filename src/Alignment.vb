@@ -331,9 +331,9 @@ fh:
                 p = 10 - sRef.Substring(iCG - 10, 10).Replace(" ", "").Length
                 j = sTemp.ToUpper.IndexOf(sSearchString.ToUpper) - p
             End If
-            ' A window that is not among the called bases has no place in the trace; the message box
-            ' reports it.
-            If sTemp.ToUpper.IndexOf(sSearchString.ToUpper) < 0 Then Throw New Exception("The sequence was not found in the trace file.")
+            ' j + p is where the window was found. A window that is not among the called bases has no
+            ' place in the trace; the message box reports it.
+            If j + p < 0 Then Throw New Exception("The sequence was not found in the trace file.")
 
             ' The window is 120 trace points either side of the second site base, clamped to the
             ' first and last called positions.
