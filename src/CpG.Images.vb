@@ -3,22 +3,6 @@ Imports System.Drawing.Drawing2D
 Partial Public Class CpG
     Inherits System.Windows.Forms.Form
 
-#Region "Private Fields"
-
-    ' Bitmap for drawing at runtime.
-
-    'Initial width of the CpGs that runs North-South on the
-    ' diagram when seen in the default orientation.
-
-    ' Height of the CpGs that runs East-West on the
-    ' diagram when seen in the default orientation.
-
-    ' Height of the bitmap.
-
-    ' Width of the bitmap.
-
-#End Region
-
 
     ''' <summary>
     ''' Cells are 10 pixels square. Column 0 holds labels, row 0 the reference, the rows below it

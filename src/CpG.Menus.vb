@@ -2,17 +2,6 @@ Option Explicit On
 Partial Public Class CpG
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-    'Consensus CpG variables
-
-    'CpG data editing variables
-
-    'MegaBase Variables
-
-
-#End Region
-
     Private Sub miText_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miText.Click
         If bStop = True Then Exit Sub
         Dim intPos, intCpG, intCols, intRows, intCount As Integer

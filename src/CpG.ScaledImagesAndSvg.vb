@@ -8,12 +8,9 @@ Imports System.Drawing.Imaging
 
 Partial Public Class CpG
     Inherits System.Windows.Forms.Form
-#Region "Variables"
-#End Region
+#Region "Scaled images and SVG"
 
-#Region "Empty Image"
-
-#Region "Empty Image Methods"
+#Region "Scaled lollipop images"
     Private Sub Draw_Image_Scale_Lolli_Labels(ByVal strfile As String)
         ' Each "CG" replaced by "C" makes the string one shorter, so this is the CG count minus
         ' one. "ACGTCGA" has 7 letters and becomes "ACTCA" with 5, giving 1. With no CG it is -1.

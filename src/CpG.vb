@@ -95,10 +95,17 @@ Partial Public Class CpG
     ''' </summary>
     Private colCpG As Collection
     Private colAlign As Collection
+    ' Bitmap for drawing at runtime.
     Private btm As Bitmap
+    'Initial width of the CpGs that runs North-South on the
+    ' diagram when seen in the default orientation.
     Private intWidth As Integer = 10
+    ' Height of the CpGs that runs East-West on the
+    ' diagram when seen in the default orientation.
     Private intHeight As Integer = 10
+    ' Height of the bitmap.
     Private btmHeight As Integer
+    ' Width of the bitmap.
     Private btmWidth As Integer
     ''' <summary>
     ''' Declared without bounds, so it is Nothing until a ReDim gives it two dimensions.

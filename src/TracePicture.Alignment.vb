@@ -2,9 +2,6 @@ Imports CpG.NucParse.FileHandling
 Partial Public Class TracePicture
     Inherits System.Windows.Forms.Form
 
-#Region "Member Variables"
-
-#End Region
 #Region "Draw Plot"
 
     Private Sub DrawPlot(ByVal StartPoint As Integer, ByVal EndPoint As Integer)

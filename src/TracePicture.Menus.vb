@@ -3,10 +3,6 @@ Imports System.IO
 Partial Public Class TracePicture
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 
     Public Sub OpenFile(ByVal strFile As String)
         If Not System.IO.File.Exists(strFile) Then

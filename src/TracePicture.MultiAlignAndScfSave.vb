@@ -2,12 +2,6 @@ Option Strict On
 Partial Public Class TracePicture
     Inherits System.Windows.Forms.Form
 
-#Region "Member Data"
-#End Region
-
-#Region "Form Controls"
-#End Region
-
 #Region "Functions"
     ''' <summary>
     ''' Returns the reference, then one pair of rows per trace: aligned reference at the odd index,

@@ -5,8 +5,6 @@ Imports System.Drawing.Imaging
 Partial Public Class TracePicture
 	Inherits System.Windows.Forms.Form
 	
-#Region "Dimnetions"
-#End Region
 
     '*************************************************************
     'plots the peaks

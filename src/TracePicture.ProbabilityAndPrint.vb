@@ -3,10 +3,6 @@ Imports ClassPBase
 Partial Public Class TracePicture
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 #Region " Drawing stuff "
 
     Private Sub BP_Prob(ByVal col As Collection, ByVal N_Distance(,) As Integer)

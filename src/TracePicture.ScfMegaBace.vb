@@ -12,10 +12,6 @@ Imports Office = Microsoft.Office.Core
 Partial Public Class TracePicture
 Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
 
 #Region " Modified file functions "
 
