@@ -17,7 +17,7 @@ Partial Public Class TracePicture
         'If it is false, it does not put data on the screen, it only takes the base calls and
         ' loads the data in memory
         Dim k As String, kk As String
-        Dim kkk As Integer, blocklenght As Integer
+        Dim intSNOffset As Integer, blocklenght As Integer
         Dim FileByteArray() As Byte
         Dim myString As String, i As Integer
         Dim prot(3) As DataStructure
@@ -51,7 +51,7 @@ Partial Public Class TracePicture
             ' Scanning backwards finds the entries nearest the end first.
             myString = Chr(FileByteArray(i)) & Chr(FileByteArray(i + 1)) & Chr(FileByteArray(i + 2)) & Chr(FileByteArray(i + 3))
             If myString = "S/N%" Then
-                kkk = Me.GetBinary(FileByteArray(i + 20) & " " & FileByteArray(i + 21) & " " & FileByteArray(i + 22) & " " & FileByteArray(i + 23))
+                intSNOffset = Me.GetBinary(FileByteArray(i + 20) & " " & FileByteArray(i + 21) & " " & FileByteArray(i + 22) & " " & FileByteArray(i + 23))
                 Exit For
             End If
         Next i
@@ -213,7 +213,7 @@ Partial Public Class TracePicture
         'If blnDraw is True => display the trace
         'else => do not draw, just load de data
         Dim k As String, kk As String
-        Dim kkk As Integer, b1 As Integer, b2 As Integer, b3 As Integer
+        Dim intSNOffset As Integer, b1 As Integer, b2 As Integer, b3 As Integer
         Dim FileByteArray() As Byte
         Dim myString As String, i As Integer
         Dim prot(3) As DataStructure
@@ -252,7 +252,7 @@ Partial Public Class TracePicture
             For i = FileByteArray.GetUpperBound(0) - 40 To 0 Step -1
                 myString = Chr(FileByteArray(i)) & Chr(FileByteArray(i + 1)) & Chr(FileByteArray(i + 2)) & Chr(FileByteArray(i + 3))
                 If myString = "S/N%" Then
-                    kkk = Me.GetBinary(FileByteArray(i + 20) & " " & FileByteArray(i + 21) & " " & FileByteArray(i + 22) & " " & FileByteArray(i + 23))
+                    intSNOffset = Me.GetBinary(FileByteArray(i + 20) & " " & FileByteArray(i + 21) & " " & FileByteArray(i + 22) & " " & FileByteArray(i + 23))
                     Exit For
                 End If
             Next i

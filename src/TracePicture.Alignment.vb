@@ -304,17 +304,17 @@ Partial Public Class TracePicture
 #Region "Find Sequence"
     ''' <summary>
     ''' Returns the start of First_Seq, the start of Second_Seq and 1 for the first pair where
-    ''' Second_Seq starts one character after First_Seq ends. mas(2) stays -1 when no pair is found.
+    ''' Second_Seq starts one character after First_Seq ends. intPair(2) stays -1 when no pair is found.
     ''' For a two-letter First_Seq at 4, Second_Seq must start at 7.
     ''' </summary>
     Private Function FindSeq(ByVal Find_in As String, ByVal First_Seq As String, ByVal Second_Seq As String) As Integer()
         Dim first_ints(0) As Integer
         Dim second_ints(0) As Integer
         Dim first_seq_ending(0) As Integer
-        Dim mas(2) As Integer
-        mas(2) = -1
+        Dim intPair(2) As Integer
+        intPair(2) = -1
         Dim first_pos As Integer = -1
-        Dim products As Integer
+        Dim intFirstLength As Integer
 
         'find every 'basic' sequence
         Do
@@ -341,19 +341,19 @@ Partial Public Class TracePicture
         Loop Until first_pos = -1
 
         'find the first complimentary sequence that ends an basic sequence
-        products = First_Seq.Length
+        intFirstLength = First_Seq.Length
         ' The last slot of first_ints is the -1 end marker, not a hit.
         For i As Integer = 0 To first_ints.GetUpperBound(0) - 1
             For j As Integer = 0 To second_ints.GetUpperBound(0)
-                If ((first_ints(i) + products + 1) = second_ints(j)) Then
-                    mas(0) = first_ints(i)
-                    mas(1) = second_ints(j)
-                    mas(2) = 1
-                    Return mas
+                If ((first_ints(i) + intFirstLength + 1) = second_ints(j)) Then
+                    intPair(0) = first_ints(i)
+                    intPair(1) = second_ints(j)
+                    intPair(2) = 1
+                    Return intPair
                 End If
             Next
         Next
-        Return mas
+        Return intPair
 
     End Function
 
@@ -548,16 +548,16 @@ Partial Public Class TracePicture
 
         k = 1
 
-        Dim linesall As String
+        Dim strFile As String
 
         Try
-            linesall = FileAccessClass.FileString(FileAccessClass.FileJob.SaveAs, "Save alignment to this file", "Aligned sequences (*.txt)|*.txt")
+            strFile = FileAccessClass.FileString(FileAccessClass.FileJob.SaveAs, "Save alignment to this file", "Aligned sequences (*.txt)|*.txt")
             ' "Cancel" or an empty name means no file was chosen.
-            If linesall = "Cancel" Or linesall = "" Then
+            If strFile = "Cancel" Or strFile = "" Then
 
                 Exit Sub
             End If
-            Dim objWriter As New System.IO.StreamWriter(linesall)
+            Dim objWriter As New System.IO.StreamWriter(strFile)
             ' strFileNames(0) labels strResult(0).
             objWriter.WriteLine(strFileNames(0) & strResult(0).TrimEnd)
 

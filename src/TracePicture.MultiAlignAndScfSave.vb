@@ -285,20 +285,20 @@ Partial Public Class TracePicture
             start = 0
         End Try
 
-        Dim perm As Integer
+        Dim intStop As Integer
         Try
-            perm = CInt(txtStop.Text.Trim)
+            intStop = CInt(txtStop.Text.Trim)
 
         Catch ex As Exception
             ' A blank or non-numeric stop box means the last sample column.
-            perm = ImageArray.GetUpperBound(1)
+            intStop = ImageArray.GetUpperBound(1)
         End Try
         ' As in DrawPlot, boxes outside the trace fall back to its ends and a reversed range is swapped.
         If start < 0 Or start > ImageArray.GetUpperBound(1) Then start = 0
-        If perm < 1 Or perm > ImageArray.GetUpperBound(1) Then perm = ImageArray.GetUpperBound(1)
-        If start > perm Then i = start : start = perm : perm = i
-        ' Samples from start through perm inclusive are saved, so there are cliplen + 1 of them.
-        cliplen = perm - start
+        If intStop < 1 Or intStop > ImageArray.GetUpperBound(1) Then intStop = ImageArray.GetUpperBound(1)
+        If start > intStop Then i = start : start = intStop : intStop = i
+        ' Samples from start through intStop inclusive are saved, so there are cliplen + 1 of them.
+        cliplen = intStop - start
 
         Dim file As System.IO.FileStream
         Dim fileWriter As System.IO.BinaryWriter

@@ -33,7 +33,7 @@ Partial Public Class TracePicture
         Dim txtImgArrayTo As Integer
         Dim Peaksize As Single
        
-        Dim jfb As Integer
+        Dim iColumn As Integer
         Dim iCounts As Integer
         Dim iRefCount As Integer
         Dim mygraphics As Graphics
@@ -151,7 +151,7 @@ Partial Public Class TracePicture
             mygraphics = Graphics.FromImage(b(iPicture))
 
             mygraphics.FillRectangle(BackBrush, PicRect)
-            For jfb = 0 To P1.Width \ 2
+            For iColumn = 0 To P1.Width \ 2
                 'draw the line
                 mygraphics.DrawLine(RedPen, CurrentX, L - CInt(ImageArray(0, i) * X), CurrentX + 2, L - CInt(ImageArray(0, i + 1) * X))
                 mygraphics.DrawLine(BlackPen, CurrentX, L - CInt(ImageArray(1, i) * X), CurrentX + 2, L - CInt(ImageArray(1, i + 1) * X))
@@ -223,7 +223,7 @@ Partial Public Class TracePicture
                 If i + 1 > ImageArray.GetUpperBound(1) - 10 Then Exit For
                 If i + 1 > txtImgArrayTo Then Exit For
 
-            Next jfb
+            Next iColumn
             ' The red line marks threshold Y on the same scale as the traces.
             mygraphics.DrawLine(System.Drawing.Pens.Red, 0, b(0).Height - X * Y, b(0).Width, b(0).Height - X * Y)
 

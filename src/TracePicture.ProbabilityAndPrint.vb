@@ -465,9 +465,9 @@ Partial Public Class TracePicture
         Dim localColorPenT As System.Drawing.Pen = New System.Drawing.Pen(Color.Green, 1)
         Dim grphx As Graphics, Bk As Bitmap, x1 As Integer
         Dim srcRect As Rectangle, f1 As Font, sB As SolidBrush
-        Dim Pn1 As Integer
+        Dim CallNum As Integer
         Dim sbrushA As SolidBrush, Im As Integer, img As Integer
-        Dim srushW As SolidBrush, fT As Single, pR As Point
+        Dim sbrushW As SolidBrush, fT As Single, pR As Point
         Dim strBasePoint As String, Points As Point
         Dim PX As Integer, StartPeak As Integer
 
@@ -508,9 +508,9 @@ Partial Public Class TracePicture
         f1 = New Font("Arial", 8)
         sB = New SolidBrush(Color.Black)
         sbrushA = New SolidBrush(Color.Red)
-        srushW = New SolidBrush(Color.White)
+        sbrushW = New SolidBrush(Color.White)
 
-        Pn1 = 0
+        CallNum = 0
         For Channel = 0 To 3
             For img = StartPeak To PX
                 If BitMapY < ImageArray(Channel, img) Then BitMapY = ImageArray(Channel, img) 'get the highest base 
@@ -533,8 +533,8 @@ Partial Public Class TracePicture
         BitMapY = Bk.Height
         Im = StartPeak  'start with the picture
         If Im >= 0 Then
-            For Pn1 = 0 To colPBase.Count - 1
-                pR = CType(colPBase(Pn1.ToString), Point)
+            For CallNum = 0 To colPBase.Count - 1
+                pR = CType(colPBase(CallNum.ToString), Point)
                 If pR.X >= Im Then Exit For
             Next
         End If
@@ -550,7 +550,7 @@ Partial Public Class TracePicture
 
         x1 = 0
         grphx = Graphics.FromImage(Bk)
-        grphx.FillRectangle(srushW, srcRect)
+        grphx.FillRectangle(sbrushW, srcRect)
 
         For img = 0 To PX - StartPeak
             'check if the X is in the image
@@ -635,9 +635,9 @@ Partial Public Class TracePicture
 
                     ' After the last call pR keeps its old position, which lies behind Im, so no
                     ' more letters match.
-                    Pn1 += 1
-                    If Pn1 < colPBase.Count Then
-                        pR = CType(colPBase(Pn1.ToString), Point)
+                    CallNum += 1
+                    If CallNum < colPBase.Count Then
+                        pR = CType(colPBase(CallNum.ToString), Point)
                     End If
                 End If
             Catch ex As Exception
