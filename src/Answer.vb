@@ -134,7 +134,7 @@ Public Class Answer
         If blnchange Then
             If MsgBox("The alignment information was edited, do you want to save the edited data?", _
                      MsgBoxStyle.YesNo, "Save edited data?") = MsgBoxResult.Yes Then
-                strText = txtAnswer.Text.ToString
+                strText = txtAnswer.Text
             Else
                 strText = strHomo
             End If

@@ -187,7 +187,7 @@ Partial Public Class CpG_Primer
         Try
             ' Fails if the length is not a number or the primer would run past the end. The title
             ' then reports failure and the drawing is not refreshed.
-            strPrimer = strRef.Substring(intStart, txtLength.Text.ToString)
+            strPrimer = strRef.Substring(intStart, txtLength.Text)
             ' Tm is taken on the sense strand before any reversal.
             intTm = Tm(strPrimer) / 10
             If chRev.Checked Then strPrimer = DNARev(strPrimer)
@@ -203,7 +203,7 @@ Partial Public Class CpG_Primer
             Dim i As Integer
             ' Implicit conversion throws on empty or non-numeric text, which puts the length back
             ' to 20.
-            i = txtLength.Text.ToString
+            i = txtLength.Text
         Catch ex As Exception
             txtLength.Text = "20"
         End Try
@@ -261,12 +261,12 @@ Partial Public Class CpG_Primer
         'Add *.txt if missing...
         If strTxtFilename.Substring(strTxtFilename.Length - 4).ToLower <> ".txt" Then strTxtFilename &= ".txt"
 
-        strTmp = strRef.Substring(intStart, txtLength.Text.ToString)
+        strTmp = strRef.Substring(intStart, txtLength.Text)
         intTm = Tm(strTmp) / 10
         If chRev.Checked = False Then
-            strInfo = txtName.Text.ToString & vbTab & "Starting at: " & intStart.ToString & vbTab & "Primer length: " & txtLength.Text.ToString & vbTab & "Forward direction" & vbTab & "Tm: " & intTm.ToString & vbTab & strTmp.ToUpper
+            strInfo = txtName.Text & vbTab & "Starting at: " & intStart.ToString & vbTab & "Primer length: " & txtLength.Text & vbTab & "Forward direction" & vbTab & "Tm: " & intTm.ToString & vbTab & strTmp.ToUpper
         Else
-            strInfo = txtName.Text.ToString & vbTab & "Starting at: " & intStart.ToString & vbTab & "Primer length: " & txtLength.Text.ToString & vbTab & "Reverse direction" & vbTab & "Tm: " & intTm.ToString & vbTab & DNARev(strTmp).ToUpper
+            strInfo = txtName.Text & vbTab & "Starting at: " & intStart.ToString & vbTab & "Primer length: " & txtLength.Text & vbTab & "Reverse direction" & vbTab & "Tm: " & intTm.ToString & vbTab & DNARev(strTmp).ToUpper
         End If
         ' True appends, so earlier primers in the file are kept.
         sw = New StreamWriter(strTxtFilename, True)
@@ -291,7 +291,7 @@ Partial Public Class CpG_Primer
     Private Sub btnTest_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnTest.Click
         Dim strPrimer As String = "", strSeq As String
         Try
-            strPrimer = strRef.Substring(intStart, txtLength.Text.ToString)
+            strPrimer = strRef.Substring(intStart, txtLength.Text)
             If chRev.Checked Then strPrimer = DNARev(strPrimer)
         Catch ex As Exception
 

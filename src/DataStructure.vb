@@ -112,7 +112,7 @@ Public Class DataStructure
 
     Public Property dataString() As String
         Get
-            Return CStr(strTag)
+            Return strTag
         End Get
         Set(ByVal Value As String)
             strTag = Value

@@ -423,8 +423,8 @@ Partial Public Class TracePicture
         Dim intScaleCounter As Integer
 
         Try
-            If txtStart.Text.ToString = "" Then txtStart.Text = "0"
-            intb = CInt(txtStart.Text.ToString)
+            If txtStart.Text = "" Then txtStart.Text = "0"
+            intb = CInt(txtStart.Text)
             If intb < 0 Or intb > ImageArray.GetUpperBound(1) Then
                 intb = 0
                 txtStart.Text = "0"
@@ -437,8 +437,8 @@ Partial Public Class TracePicture
         End Try
 
         Try
-            If txtStop.Text.ToString = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
-            intA = CInt(txtStop.Text.ToString)
+            If txtStop.Text = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
+            intA = CInt(txtStop.Text)
             If intA < 1 Or intA > ImageArray.GetUpperBound(1) Then
                 intA = ImageArray.GetUpperBound(1)
                 txtStop.Text = ImageArray.GetUpperBound(1).ToString

@@ -413,7 +413,7 @@ Partial Public Class TracePicture
                             Dim RefPlace(colRef.Count - 1) As Integer
                             For iLoop As Integer = 0 To colRef.Count - 1
                                 pBases = colRef.Item(iLoop.ToString)
-                                sRow = sRow & CType(Chr(pBases.Y), String)
+                                sRow = sRow & Chr(pBases.Y)
                                 RefPlace(iLoop) = pBases.X
                             Next
                             If iNewRes.Reverse = False Or Current_type = Seq_Type.txt Then
@@ -602,7 +602,7 @@ Partial Public Class TracePicture
                         Dim RefPlace(colRef.Count - 1) As Integer
                         For iLoop As Integer = 0 To colRef.Count - 1
                             pBases = colRef.Item(iLoop.ToString)
-                            sRow = sRow & CType(Chr(pBases.Y), String)
+                            sRow = sRow & Chr(pBases.Y)
                             RefPlace(iLoop) = pBases.X
                         Next
                         ' A reverse trace's row is the reverse complement of the reference.

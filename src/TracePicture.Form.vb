@@ -592,7 +592,7 @@ Partial Public Class TracePicture
         End Try
 
         Try
-            Dim intCut As Integer = CInt(TextBox1.Text.ToString)
+            Dim intCut As Integer = CInt(TextBox1.Text)
             ' The upper bound is the P1 height divided by the scale: a 96-pixel box at 2X allows 0
             ' to 48, and at 1/2X allows 0 to 192. Only a value in range becomes the cut off.
             If intCut > CInt(Me.P1.Height / d) Or intCut < 0 Then

@@ -61,8 +61,8 @@ Partial Public Class TracePicture
 
         'check the starting and ending data for array
         Try
-            If txtStart.Text.ToString = "" Then txtStart.Text = "0"
-            txtImgArray = CInt(txtStart.Text.ToString)
+            If txtStart.Text = "" Then txtStart.Text = "0"
+            txtImgArray = CInt(txtStart.Text)
             ' The last sample cannot start a plot, which draws each sample to the next.
             If txtImgArray < 0 Or txtImgArray >= ImageArray.GetUpperBound(1) Then
                 txtImgArray = 0
@@ -73,8 +73,8 @@ Partial Public Class TracePicture
             txtStart.Text = "0"
         End Try
         Try
-            If txtStop.Text.ToString = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
-            txtImgArrayTo = CInt(txtStop.Text.ToString)
+            If txtStop.Text = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
+            txtImgArrayTo = CInt(txtStop.Text)
             If txtImgArrayTo < 1 Or txtImgArrayTo > ImageArray.GetUpperBound(1) Then
                 txtImgArrayTo = ImageArray.GetUpperBound(1)
                 txtStop.Text = ImageArray.GetUpperBound(1).ToString
@@ -167,7 +167,7 @@ Partial Public Class TracePicture
                                 ' Several reference letters at the same sample are stacked 10 px
                                 ' apart.
                                 Do
-                                    mygraphics.DrawString(Chr(Peak2.Y), MyFont, MyBrush, CInt(CurrentX), CInt(30 + skipping))
+                                    mygraphics.DrawString(Chr(Peak2.Y), MyFont, MyBrush, CurrentX, 30 + skipping)
                                     iRefCount = iRefCount + 1
                                     If (iRefCount + 1) < colRef.Count Then Peak2 = CType(colRef.Item(iRefCount.ToString()), Point)
                                     skipping = skipping + 10
@@ -179,9 +179,9 @@ Partial Public Class TracePicture
                         If (iCounts + 1) < colPBase.Count Then
                             Select Case Peak.Y
                                 Case 65, 67, 71, 84 'Asc("A"), Asc("C"), Asc("G"), Asc("T")
-                                    mygraphics.DrawString(Chr(Peak.Y), MyFont, MyBrush, CInt(CurrentX), CInt(20))
+                                    mygraphics.DrawString(Chr(Peak.Y), MyFont, MyBrush, CurrentX, 20)
                                 Case Else
-                                    mygraphics.DrawString(Chr(Peak.Y), MyFont, MyBrush, CInt(CurrentX), CInt(20))
+                                    mygraphics.DrawString(Chr(Peak.Y), MyFont, MyBrush, CurrentX, 20)
 
                             End Select
 
@@ -200,7 +200,7 @@ Partial Public Class TracePicture
                         Current_Base_Display = 1
                         mygraphics.DrawLine(System.Drawing.Pens.Black, CurrentX, b(0).Height, CurrentX, 30)
                         ' iCounts has already moved past the last printed base, hence the - 1.
-                        mygraphics.DrawString((iCounts - 1).ToString, MyFont, MyBrush, CInt(CurrentX), CInt(5))
+                        mygraphics.DrawString((iCounts - 1).ToString, MyFont, MyBrush, CurrentX, 5)
                     End If
                 Else
                     If ShowMessage Then
@@ -210,7 +210,7 @@ Partial Public Class TracePicture
                         If iPeaknocounter = 101 Then
                             iPeaknocounter = 1
                             mygraphics.DrawLine(System.Drawing.Pens.Black, CurrentX, b(0).Height, CurrentX, 30)
-                            mygraphics.DrawString(i.ToString, MyFont, MyBrush, CInt(CurrentX), 5)
+                            mygraphics.DrawString(i.ToString, MyFont, MyBrush, CurrentX, 5)
 
                         End If
                     End If
@@ -543,8 +543,8 @@ Partial Public Class TracePicture
         Dim tmpNo As Integer
 
         Try
-            If txtStart.Text.ToString = "" Then txtStart.Text = "0"
-            txtImgArray = CInt(txtStart.Text.ToString)
+            If txtStart.Text = "" Then txtStart.Text = "0"
+            txtImgArray = CInt(txtStart.Text)
             If txtImgArray < 0 Or txtImgArray > ImageArray.GetUpperBound(1) Then
                 txtImgArray = 0
                 txtStart.Text = "0"
@@ -554,8 +554,8 @@ Partial Public Class TracePicture
             txtStart.Text = "0"
         End Try
         Try
-            If txtStop.Text.ToString = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
-            txtImgArrayTo = CInt(txtStop.Text.ToString)
+            If txtStop.Text = "" Then txtStop.Text = ImageArray.GetUpperBound(1).ToString
+            txtImgArrayTo = CInt(txtStop.Text)
             If txtImgArrayTo < 1 Or txtImgArrayTo > ImageArray.GetUpperBound(1) Then
                 txtImgArrayTo = ImageArray.GetUpperBound(1)
                 txtStop.Text = ImageArray.GetUpperBound(1).ToString

@@ -279,7 +279,7 @@ Partial Public Class TracePicture
         Try
             ' Text that does not convert ends the method and keeps the earlier range. Out-of-range
             ' numbers fall back to the first or last scan, and a reversed range is swapped below.
-            intStartp = CType(txtStart.Text.ToString, Integer)
+            intStartp = CType(txtStart.Text, Integer)
             If intStartp < 0 Or intStartp > ImageArray.GetUpperBound(1) Then
                 intStartp = 0
             End If
@@ -287,7 +287,7 @@ Partial Public Class TracePicture
             Exit Sub
         End Try
         Try
-            intEndp = CType(txtStop.Text.ToString, Integer)
+            intEndp = CType(txtStop.Text, Integer)
             If intEndp < 1 Or intEndp > ImageArray.GetUpperBound(1) Then
                 intEndp = ImageArray.GetUpperBound(1)
             End If
@@ -358,8 +358,8 @@ Partial Public Class TracePicture
         Dim strFileName As String = strDataFile.Substring(strDataFile.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
 
         grphx.DrawString("Page " & Me.intPage & " of sequence from file " & strFileName & _
-            ". Using a base call cut off of " & TextBox1.Text.ToString & " between scans: " & _
-                txtStart.Text.ToString & " to " & txtStop.Text.ToString, f1, sbrush, 65, 55)
+            ". Using a base call cut off of " & TextBox1.Text & " between scans: " & _
+                txtStart.Text & " to " & txtStop.Text, f1, sbrush, 65, 55)
 
 
         Dim nPanelsPerPage As Integer
@@ -381,9 +381,9 @@ Partial Public Class TracePicture
                             ' 65, 67, 71 and 84 are the codes of A, C, G and T; any other letter
                             ' is printed in red.
                             Case 65, 67, 71, 84
-                                grphx.DrawString(CType(Chr(p.Y), String), f1, sbrush, xPanel, ypoint - 90)
+                                grphx.DrawString(Chr(p.Y), f1, sbrush, xPanel, ypoint - 90)
                             Case Else
-                                grphx.DrawString(CType(Chr(p.Y), String), f1, sbrushA, xPanel, ypoint - 90)
+                                grphx.DrawString(Chr(p.Y), f1, sbrushA, xPanel, ypoint - 90)
                         End Select
                         i = i + 1
                         ' Reading past the last key of colPBase throws. The empty Catch lets the
@@ -571,7 +571,7 @@ Partial Public Class TracePicture
                                 If RefNum + Offset <= colRef.Count - 1 Then
                                     RefPoint = CType(colRef((RefNum + Offset).ToString), Point)
                                     If RefPoint.Y <> 0 Then
-                                        grphx.DrawString(CType(Chr(RefPoint.Y), String), f1, sB, x1, 30 + RefY)
+                                        grphx.DrawString(Chr(RefPoint.Y), f1, sB, x1, 30 + RefY)
                                     End If
                                 End If
                                 RefNum += 1
@@ -585,7 +585,7 @@ Partial Public Class TracePicture
 
                 If pR.X = Im Then
                     If BaseNum > 0 Then
-                        grphx.DrawString(CType(Chr(pR.Y), String), f1, sB, x1, 20)
+                        grphx.DrawString(Chr(pR.Y), f1, sB, x1, 20)
                         BaseNum -= 1
                     ElseIf switch > 0 Then
                         ' The call is sampled two scans after its position. Channels map to
@@ -623,14 +623,14 @@ Partial Public Class TracePicture
                                     grphx.DrawString("K", f1, sbrushA, x1, 20)
                             End Select
                         Else
-                            grphx.DrawString(CType(Chr(pR.Y), String), f1, sbrushA, x1, 20)
+                            grphx.DrawString(Chr(pR.Y), f1, sbrushA, x1, 20)
                             strType = strType.Substring(0, 1)
                         End If
                         ' The red line marks each checked call below the letters.
                         grphx.DrawLine(Pens.Red, x1 + 4, 50, x1 + 4, P1.Height)
                         switch -= 1
                     Else
-                        grphx.DrawString(CType(Chr(pR.Y), String), f1, sB, x1, 20)
+                        grphx.DrawString(Chr(pR.Y), f1, sB, x1, 20)
                     End If
 
                     ' After the last call pR keeps its old position, which lies behind Im, so no
