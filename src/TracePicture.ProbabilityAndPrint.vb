@@ -22,10 +22,10 @@ Partial Public Class TracePicture
             bp.X = p.X
             bp.Y = p.Y
 
-            A(0) = Maxium_Intensity(0, bp.X, 2)
-            A(1) = Maxium_Intensity(1, bp.X, 2)
-            A(2) = Maxium_Intensity(2, bp.X, 2)
-            A(3) = Maxium_Intensity(3, bp.X, 2)
+            A(Peak.Height_T) = Maxium_Intensity(Peak.Height_T, bp.X, 2)
+            A(Peak.Height_G) = Maxium_Intensity(Peak.Height_G, bp.X, 2)
+            A(Peak.Height_C) = Maxium_Intensity(Peak.Height_C, bp.X, 2)
+            A(Peak.Height_A) = Maxium_Intensity(Peak.Height_A, bp.X, 2)
 
             Select Case p.Y
                 Case Asc("A")
