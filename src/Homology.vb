@@ -864,7 +864,6 @@ Public Class Homology
         End Try
     End Sub
     Private Function Extend(ByVal Qstart As Integer, ByVal Rstart As Integer) As Graph_Node
-        Dim DNode As Graph_Node
         Dim ExtendF, ExtendG, RefStart, RefStart2, Temp As Integer
         Dim Weiter As Boolean
         RefStart = Rstart + iWord 'I put RefStart2 here because I wanted the forward shift not the backward one
@@ -931,8 +930,7 @@ Public Class Homology
         If Weiter Then Weiter = False
         ' Passed as reference start, reference end, query start, query end, the same order as the
         ' end sentinel in FootPrint.
-        DNode = New Graph_Node(RefStart2, RefStart, ExtendG, ExtendF)
-        Return DNode
+        Return New Graph_Node(RefStart2, RefStart, ExtendG, ExtendF)
     End Function
     Public Function Reverse_Comp(ByVal Forward_Sequence As String) As String
         Dim A As Integer

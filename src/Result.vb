@@ -143,10 +143,8 @@ Public Class Result
 
     Public ReadOnly Property Get_Query_Offset() As Integer
         Get
-            Dim iOffset As Integer
             ' Returns -1 when the space-stripped query does not occur in ColQuery.
-            iOffset = strColQuery.IndexOf(strQuery.Replace(" ", ""))
-            Return iOffset
+            Return strColQuery.IndexOf(strQuery.Replace(" ", ""))
         End Get
     End Property
 
